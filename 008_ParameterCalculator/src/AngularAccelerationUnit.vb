@@ -1,0 +1,14 @@
+Public Class AngularAccelerationUnit
+  Inherits BaseUnit
+
+  ''' <summary>
+  ''' Dividing or multiplying angular acceleration by any unit gives an unknown unit.
+  ''' </summary>
+  Protected Overrides Function PrivDiv(ByRef OtherUnit As BaseUnit) As BaseUnit
+    Return BaseUnit.Unknown
+  End Function
+
+  Protected Overrides Function PrivMult(ByRef OtherUnit As BaseUnit) As BaseUnit
+    Return BaseUnit.Unknown
+  End Function
+End Class
