@@ -47,4 +47,12 @@ Namespace My
             End Get
         End Property
     End Class
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
+    Friend Module MySettingsProperty
+        Friend ReadOnly Property Settings() As Global.ParameterCalculator.My.MySettings
+            Get
+                Return Global.ParameterCalculator.My.MySettings.Default
+            End Get
+        End Property
+    End Module
 End Namespace
