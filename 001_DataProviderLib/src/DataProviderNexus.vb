@@ -650,6 +650,39 @@ Public Class DataProviderNexus
             Return ""
         End Try
     End Function
+    Public Overrides Function GetTrajectoryPoints(_TrajIndex As Integer) As TrajectoryPoint()
+        ' Element 0 is MyStartFrame, as in DataProviderC3D; frames past the session data are invalid.
+        Dim MyPoints(MyEndFrame - MyStartFrame) As TrajectoryPoint
+        For c = 0 To MyPoints.Length - 1
+            MyPoints(c) = MyTrajectories(_TrajIndex)(c)
+        Next
+        Return MyPoints
+    End Function
+    Public Overrides Function GetTrajectoryPoint(_TrajIndex As Integer, _FrameNumber As Integer) As TrajectoryPoint
+        Try
+            Return MyTrajectories(_TrajIndex)(_FrameNumber - MyStartFrame)
+        Catch ex As Exception
+            Return GetInvalidPoint()
+        End Try
+    End Function
+    Public Overrides Function GetBoundingBox() As BoundingBox
+        Dim MyBox As New BoundingBox
+        For Each MyTrajectory In MyTrajectories
+            ExpandBoundingBox(MyTrajectory, MyBox)
+        Next
+        Return MyBox
+    End Function
+    Public Overrides Sub ExpandBoundingBox(subject As String, trajectory As String, ByRef BB As BoundingBox)
+        For Each MyTrajectory In MyTrajectories
+            If MyTrajectory.SubjectName = subject AndAlso MyTrajectory.Name = trajectory Then ExpandBoundingBox(MyTrajectory, BB)
+        Next
+    End Sub
+    Private Sub ExpandBoundingBox(_trajectory As NexusTrajectory, _box As BoundingBox)
+        ' Invalid points are skipped by Expand.
+        For c = 0 To MyEndFrame - MyStartFrame
+            _box.Expand(_trajectory(c))
+        Next
+    End Sub
     Public Overrides Function GetTrajectoryUnit(_TrajectoryIndex As Integer) As String
         Try
             Return MyTrajectories(_TrajectoryIndex).Unit
