@@ -1,4 +1,4 @@
-Namespace DataProviderLib
+Namespace Global.DataProviderLib
 ''' <summary>
 ''' These are Friend constants, so only code inside this assembly can see them.
 ''' </summary>
