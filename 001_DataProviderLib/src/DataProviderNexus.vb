@@ -668,16 +668,16 @@ Public Class DataProviderNexus
     Public Overrides Function GetBoundingBox() As BoundingBox
         Dim MyBox As New BoundingBox
         For Each MyTrajectory In MyTrajectories
-            ExpandBoundingBox(MyTrajectory, MyBox)
+            ExpandBox(MyTrajectory, MyBox)
         Next
         Return MyBox
     End Function
     Public Overrides Sub ExpandBoundingBox(subject As String, trajectory As String, ByRef BB As BoundingBox)
         For Each MyTrajectory In MyTrajectories
-            If MyTrajectory.SubjectName = subject AndAlso MyTrajectory.Name = trajectory Then ExpandBoundingBox(MyTrajectory, BB)
+            If MyTrajectory.SubjectName = subject AndAlso MyTrajectory.Name = trajectory Then ExpandBox(MyTrajectory, BB)
         Next
     End Sub
-    Private Sub ExpandBoundingBox(_trajectory As NexusTrajectory, _box As BoundingBox)
+    Private Sub ExpandBox(_trajectory As NexusTrajectory, _box As BoundingBox)
         ' Invalid points are skipped by Expand.
         For c = 0 To MyEndFrame - MyStartFrame
             _box.Expand(_trajectory(c))

@@ -184,7 +184,7 @@ namespace C3DLibrary
 
         public void AddEvent(C3DAddEvent e)
         {
-            events.Add(new C3DEvent(e.Label, e.Time, e.Context, noSubject));
+            events.Add(new C3DEvent(e.Label, e.Time, e.Context, SubjectNamed(e.Subject)));
             eventsChanged = true;
         }
 

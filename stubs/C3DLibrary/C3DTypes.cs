@@ -70,7 +70,7 @@ namespace C3DLibrary
     {
         internal C3DSubject(string name, string prefix) { Name = name; Prefix = prefix; }
         public string Name { get; }
-        internal string Prefix { get; }
+        public string Prefix { get; }
     }
 
     public class C3DAnalogChannel
@@ -127,6 +127,8 @@ namespace C3DLibrary
         public float Time { get; }
         public string Context { get; }
         public string Label { get; }
+        /// <summary>Name of the subject the event belongs to; none when empty.</summary>
+        public string Subject { get; set; } = "";
     }
 
     public class C3DForcePlate

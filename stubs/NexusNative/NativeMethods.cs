@@ -268,7 +268,7 @@ public static unsafe class NativeMethods
         Session s = Connected(handle);
         if (s == null) return R.NotConnected;
         if (s.OutputDetails(subject, name) == null || data.Length != 3) return R.ApplicationError;
-        return s.WriteOutput(name, data, exists) ? R.Success : R.ApplicationError;
+        return s.WriteOutput(subject, name, data, exists) ? R.Success : R.ApplicationError;
     }
 
     public static R GetAnalysisParamNames(IntPtr handle, string subject, out std.ah* names, out int count)
