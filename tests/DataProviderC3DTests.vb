@@ -55,7 +55,7 @@ Public Class DataProviderC3DTests
     End Sub
 
     ''' <summary>Frames 3 to 5 at 100 Hz: LASI has a gap at frame 3; two analog channels at 1000 Hz hold raw sample numbers.</summary>
-    Private Shared Function MakeTrial() As String
+    Friend Shared Function MakeTrial() As String
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Walk01.c3d")
         Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
         Dim pts As Single(,,) = {{{0, 0, 0, -1}, {100, 0, 900, 2}, {10, 0, 0, 1}},

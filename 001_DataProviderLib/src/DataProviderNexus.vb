@@ -246,6 +246,7 @@ Public Class DataProviderNexus
             IsModelOutput = True
             MyNeedsSaving = True
             HasReadUnit = True
+            HasReadData = True
 
             ReDim X(_X.Length - 1)
             ReDim Y(X.Length - 1)

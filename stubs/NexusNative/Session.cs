@@ -58,7 +58,8 @@ internal class Session
         Subject = file.SubjectCount > 0 ? file.GetSubject(0).Name : null;
 
         // Each force plate is a device; the other analog channels make one more. Every channel is an output of its own.
-        int ratio = Math.Max(1, file.AnalogToVideoRatio), samples = (int)(EndFrame - StartFrame + 1) * ratio;
+        // Samples count from frame 1 (NaN before the trial), the sample numbers DataProviderLib uses for C3D files too.
+        int ratio = Math.Max(1, file.AnalogToVideoRatio), samples = (int)EndFrame * ratio;
         var plates = Enumerable.Range(0, file.ForceplateCount).Select(i => file.GetForceplate(i).AnalogChannelIndices.Select(c => c - 1).ToList()).ToList();
         plates.Add(Enumerable.Range(0, file.AnalogChannelCount).Where(c => !plates.Any(p => p.Contains(c))).ToList());
         for (int d = 0; d < plates.Count; d++)
@@ -69,7 +70,7 @@ internal class Session
             {
                 var channel = file.GetAnalogChannel(c);
                 device.Outputs.Add(new DeviceOutput { Name = channel.Name, Type = device.Type, Unit = channel.Unit, ChannelNames = new[] { channel.Name },
-                    Read = k => Enumerable.Range((file.StartFrame - 1) * ratio, samples).Select(n => channel.GetDataAt(n).ToDouble()).ToArray() });
+                    Read = k => Enumerable.Range(0, samples).Select(n => channel.GetDataAt(n).ToDouble()).ToArray() });
             }
             if (device.Outputs.Count > 0) Devices.Add(device);
         }
