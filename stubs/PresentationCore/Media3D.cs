@@ -39,6 +39,21 @@ namespace System.Windows.Media.Media3D
             double half = angleInDegrees * Math.PI / 360, s = Math.Sin(half) / axis.Length;
             X = axis.X * s; Y = axis.Y * s; Z = axis.Z * s; W = Math.Cos(half);
         }
+
+        /// <summary>Spherical interpolation from from (t = 0) to to (t = 1) along the shorter arc, on unit quaternions.</summary>
+        public static Quaternion Slerp(Quaternion from, Quaternion to, double t)
+        {
+            double na = Math.Sqrt(from.X * from.X + from.Y * from.Y + from.Z * from.Z + from.W * from.W);
+            double nb = Math.Sqrt(to.X * to.X + to.Y * to.Y + to.Z * to.Z + to.W * to.W);
+            double cos = (from.X * to.X + from.Y * to.Y + from.Z * to.Z + from.W * to.W) / (na * nb);
+            double sb = cos < 0 ? -1 : 1;
+            cos = Math.Min(1, Math.Abs(cos));
+            double angle = Math.Acos(cos), sin = Math.Sin(angle);
+            double wa = sin < 1e-9 ? 1 - t : Math.Sin((1 - t) * angle) / sin;
+            double wb = (sin < 1e-9 ? t : Math.Sin(t * angle) / sin) * sb;
+            return new Quaternion(wa * from.X / na + wb * to.X / nb, wa * from.Y / na + wb * to.Y / nb,
+                                  wa * from.Z / na + wb * to.Z / nb, wa * from.W / na + wb * to.W / nb);
+        }
     }
 
     /// <summary>Row-vector convention, as WPF: a point p maps to p * M, the offsets in the fourth row.</summary>
@@ -84,6 +99,47 @@ namespace System.Windows.Media.Media3D
         };
 
         public void Translate(Vector3D v) => this = this * new Matrix3D { M11 = 1, M22 = 1, M33 = 1, M44 = 1, OffsetX = v.X, OffsetY = v.Y, OffsetZ = v.Z };
+
+        /// <summary>Appends the rotation q: this becomes this * R(q).</summary>
+        public void Rotate(Quaternion q) => this = this * RotationOf(q);
+
+        /// <summary>Inverts the matrix in place (Gauss-Jordan with partial pivoting); throws when it is singular.</summary>
+        public void Invert()
+        {
+            var a = new double[,] { { M11, M12, M13, M14 }, { M21, M22, M23, M24 }, { M31, M32, M33, M34 }, { OffsetX, OffsetY, OffsetZ, M44 } };
+            var inv = new double[4, 4];
+            for (int i = 0; i < 4; i++) inv[i, i] = 1;
+            double det = 1;
+            for (int c = 0; c < 4; c++)
+            {
+                int p = c;
+                for (int r = c + 1; r < 4; r++) if (Math.Abs(a[r, c]) > Math.Abs(a[p, c])) p = r;
+                if (p != c) { Swap(a, p, c); Swap(inv, p, c); det = -det; }
+                double d = a[c, c];
+                det *= d;
+                if (d == 0) break;
+                for (int j = 0; j < 4; j++) { a[c, j] /= d; inv[c, j] /= d; }
+                for (int r = 0; r < 4; r++)
+                {
+                    if (r == c || a[r, c] == 0) continue;
+                    double f = a[r, c];
+                    for (int j = 0; j < 4; j++) { a[r, j] -= f * a[c, j]; inv[r, j] -= f * inv[c, j]; }
+                }
+            }
+            if (Math.Abs(det) < 2.220446049250313e-15) throw new InvalidOperationException("Matrix3D is not invertible.");
+            this = new Matrix3D
+            {
+                M11 = inv[0, 0], M12 = inv[0, 1], M13 = inv[0, 2], M14 = inv[0, 3],
+                M21 = inv[1, 0], M22 = inv[1, 1], M23 = inv[1, 2], M24 = inv[1, 3],
+                M31 = inv[2, 0], M32 = inv[2, 1], M33 = inv[2, 2], M34 = inv[2, 3],
+                OffsetX = inv[3, 0], OffsetY = inv[3, 1], OffsetZ = inv[3, 2], M44 = inv[3, 3]
+            };
+        }
+
+        static void Swap(double[,] m, int a, int b)
+        {
+            for (int j = 0; j < 4; j++) { double t = m[a, j]; m[a, j] = m[b, j]; m[b, j] = t; }
+        }
 
         public void RotateAt(Quaternion q, Point3D center)
         {
