@@ -165,7 +165,7 @@ public static unsafe class NativeMethods
         R result = Find(s, s == null ? null : s.Devices, deviceID, out d);
         if (d != null) result = Find(s, d.Outputs, outputID, out o);
         bool known = o != null && channelID >= 1 && channelID <= o.ChannelNames.Length;
-        data = known ? o.Read((int)channelID - 1) : new double[0];
+        data = known ? o.Read() : new double[0];
         ready = known;
         rate = known ? d.Rate : 0;
         return result == R.Success && !known ? R.ApplicationError : result;

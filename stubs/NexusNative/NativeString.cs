@@ -10,7 +10,7 @@ namespace ValnebexSDKClientCPP
         public enum Enum
         {
             Success, NotConnected, RequestTimedOut, ReplyParsingError, ApplicationError,
-            InvalidFrameNumber, ConversionError, ExpectedOneFrame, UnknownStatus
+            InvalidFrameNumber, ConversionError, ExpectedOneFrame
         }
     }
 }

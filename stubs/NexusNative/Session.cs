@@ -17,7 +17,7 @@ internal class Session
     {
         public string Name, Type, Unit;
         public string[] ChannelNames;
-        public Func<int, double[]> Read;
+        public Func<double[]> Read;
     }
 
     // Quantity of a model output by its unit; trajectories with any other unit are markers.
@@ -37,7 +37,7 @@ internal class Session
         IPAddress address;
         if (string.Equals(host, "localhost", StringComparison.OrdinalIgnoreCase) || string.Equals(host, Dns.GetHostName(), StringComparison.OrdinalIgnoreCase)) return true;
         if (!IPAddress.TryParse(host, out address)) return false;
-        return IPAddress.IsLoopback(address) || Dns.GetHostAddresses(Dns.GetHostName()).Contains(address) || NetworkInterface.GetAllNetworkInterfaces()
+        return IPAddress.IsLoopback(address) || NetworkInterface.GetAllNetworkInterfaces()
             .SelectMany(n => n.GetIPProperties().UnicastAddresses).Any(u => u.Address.Equals(address));
     }
 
@@ -70,7 +70,7 @@ internal class Session
             {
                 var channel = file.GetAnalogChannel(c);
                 device.Outputs.Add(new DeviceOutput { Name = channel.Name, Type = device.Type, Unit = channel.Unit, ChannelNames = new[] { channel.Name },
-                    Read = k => Enumerable.Range(0, samples).Select(n => channel.GetDataAt(n).ToDouble()).ToArray() });
+                    Read = () => Enumerable.Range(0, samples).Select(n => channel.GetDataAt(n).ToDouble()).ToArray() });
             }
             if (device.Outputs.Count > 0) Devices.Add(device);
         }
