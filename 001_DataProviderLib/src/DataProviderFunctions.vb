@@ -8,13 +8,19 @@ Public Module DataProviderFunctions
     Public Const DP_FootOffString As String = "Foot Off"
     Public Const DP_GeneralEventString As String = "Event"
     ''' <summary>
-    ''' The fifteen names line up position by position with NexusEvents below; change both arrays
-    ''' together.
+    ''' One name per EEventTypes value. The first fifteen line up position by position with
+    ''' NexusEvents below; change both arrays together.
     ''' </summary>
     Public EventNames() As String = New String() {"Left Custom Event", "Left Foot Strike", "Left Foot Off", "Left Foot General", _
                                                   "Right Custom Event", "Right Foot Strike", "Right Foot Off", "Right Foot General", _
                                                   "General Custom Event", "General Foot Strike", "General Foot Off", "General General", _
-                                                  "First Valid Frame", "Last Valid Frame", "None"}
+                                                  "First Valid Frame", "Last Valid Frame", "None", _
+                                                  "Custom Event", "Calculated Event", "Unknown", "Label", _
+                                                  "Begin of Movement", "Begin of Moving Away", "Begin of Moving Close", _
+                                                  "End of Movement", "End of Moving Away", "End of Moving Close", "Max Deviation", "Max Speed", _
+                                                  "Movement Transition", "Moving Away Transition", "Moving Close Transition", _
+                                                  "Min Between", "Max Between", "Minimum", "Maximum", _
+                                                  "Continuous", "First", "Last", "Previous", "Following"}
     Public Structure NexusEventName
         Public Context As String
         Public Name As String

@@ -1,6 +1,7 @@
 ''' <summary>
-''' Members number implicitly from 0 to 12, so inserting or reordering one renumbers every later
-''' member. None is last, so a default EEventTypes is LeftCustom, not None.
+''' Members number implicitly from 0, so inserting or reordering one renumbers every later
+''' member. The first fifteen, up to None, are the C3D/Nexus kinds; a default EEventTypes is
+''' LeftCustom, not None. The calculator's kinds follow None, then other names of kinds above.
 ''' </summary>
 Public Enum EEventTypes
     LeftCustom
@@ -22,4 +23,35 @@ Public Enum EEventTypes
     LastValidFrame
 
     None
+
+    Custom
+    Calculated
+    Unknown
+    Label
+    BeginOfMovement
+    BeginOfMovingAway
+    BeginOfMovingClose
+    EndOfMovement
+    EndOfMovingAway
+    EndOfMovingClose
+    MaxDeviation
+    MaxSpeed
+    MovementTransition
+    MovingAwayTransition
+    MovingCloseTransition
+    MinBetween
+    MaxBetween
+    Minimum
+    Maximum
+    Continuous
+    First
+    Last
+    Previous
+    Following
+
+    FirstFrame = FirstValidFrame
+    LastFrame = LastValidFrame
+    LE_CUSTOM_EVENT = Custom
+    LE_USER_CUSTOM = Custom
+    LE_CALCULATED_MARKER_EVENT = Calculated
 End Enum

@@ -104,11 +104,11 @@ Friend MustInherit Class BaseFunction
             If Factors(i) <> 1 Then
                 s = s & "*" & Factors(i).ToString
             End If
-            ' Relies on the order of ETimeOptions. Options after OffsetFromTrialEndFrames also
-            ' show the event name. Options between AtGivenTime and it show only the option.
-            If TimeOptions(i) > Globals.ETimeOptions.OffsetFromTrialEndFrames Then
+            ' Relies on the order of ETimeOptions. Options after LastValidFrame also
+            ' show the event name. Options between Continuous and it show only the option.
+            If TimeOptions(i) > Globals.ETimeOptions.LastValidFrame Then
                 s = s & " @ " & TimeOptions(i).ToString & " " & Events(i)
-            ElseIf TimeOptions(i) > Globals.ETimeOptions.AtGivenTime Then
+            ElseIf TimeOptions(i) > Globals.ETimeOptions.Continuous Then
                 s = s & " @ " & TimeOptions(i).ToString
             End If
             d = d.Replace(TokenStrings(i), s)

@@ -694,8 +694,8 @@ Friend Class Calculated
             ' Only slots still holding NoVariable are resolved, so repeated calls leave already
             ' resolved arguments alone. The i-th Variable element is mapped to slot i.
             If TypeOf (MyArgList(i)) Is NoVariable Then
-                Dim typeName As String = XV.ElementAtOrDefault(i).@Type.GetString()
-                Dim referencedLabel As String = XV.ElementAtOrDefault(i).@Label.GetString()
+                Dim typeName As String = GetString(XV.ElementAtOrDefault(i).@Type, "")
+                Dim referencedLabel As String = GetString(XV.ElementAtOrDefault(i).@Label, "")
                 ' A self reference is skipped and leaves the slot as NoVariable.
                 If referencedLabel <> MyLabel Then
                     If Not String.IsNullOrEmpty(typeName) Then
@@ -709,24 +709,24 @@ Friend Class Calculated
                                 End If
                                 MyArgList(i) = var
                                 MyProjection(i) = EDefaultComponent.NA
-                                MyFactors(i) = XV.ElementAtOrDefault(i).@Factor.GetDouble(1.0)
+                                MyFactors(i) = GetDouble(XV.ElementAtOrDefault(i).@Factor, 1.0)
                                 ' Param and ReferenceVariable are written on every Variable
                                 ' element; the last resolved element sets them.
-                                Me.MyParamValue = XV.ElementAtOrDefault(i).@Param.GetDouble()
-                                Me.MyReferenceVariable = XV.ElementAtOrDefault(i).@ReferenceVariable.GetString()
+                                Me.MyParamValue = GetDouble(XV.ElementAtOrDefault(i).@Param, 0.0)
+                                Me.MyReferenceVariable = GetString(XV.ElementAtOrDefault(i).@ReferenceVariable, "")
 
                                 ' Projection names are matched against the enum of the argument's
                                 ' value type. An unknown name leaves the projection at NA.
                                 Dim projEnum As Type = var.GetDefaultValue.GetProjectionEnum
                                 Dim names() As String = System.Enum.GetNames(projEnum)
-                                Dim pos = Array.IndexOf(names, XV.ElementAtOrDefault(i).@Projection.GetString)
+                                Dim pos = Array.IndexOf(names, GetString(XV.ElementAtOrDefault(i).@Projection, ""))
                                 If pos >= 0 Then MyProjection(i) = System.Enum.GetValues(projEnum)(pos)
 
                                 MyEvents(i) = ""
-                                MyTimeOptions(i) = XV.ElementAtOrDefault(i).@TimeOption.GetEnum(GetType(ETimeOptions), ETimeOptions.Continuous)
+                                MyTimeOptions(i) = GetEnum(XV.ElementAtOrDefault(i).@TimeOption, GetType(ETimeOptions), ETimeOptions.Continuous)
                                 ' Event names are read only for non-Continuous time options.
                                 If MyTimeOptions(i) <> ETimeOptions.Continuous Then
-                                    MyEvents(i) = XV.ElementAtOrDefault(i).@Event.GetString
+                                    MyEvents(i) = GetString(XV.ElementAtOrDefault(i).@Event, "")
                                 End If
 
                                 Exit For
@@ -748,9 +748,9 @@ Friend Class Calculated
 
     Public Overrides Sub ReadXML(ByRef XERoot As XElement)
         MyBase.ReadXML(XERoot)
-        MyFunction = Functions.GetFunction(XERoot.@Function.GetString)
-        MyNegateToken = XERoot.@Negate.GetEnum(GetType(ENegateValues), ENegateValues.PPP)
-        MyWriteToC3D = XERoot.@WriteToC3D.GetBoolean()
+        MyFunction = Functions.GetFunction(GetString(XERoot.@Function, ""))
+        MyNegateToken = GetEnum(XERoot.@Negate, GetType(ENegateValues), ENegateValues.PPP)
+        MyWriteToC3D = GetBoolean(XERoot.@WriteToC3D, False)
 
         ' Kept so ResolveXML can read the Variable elements once the variable list is available.
         MyXERoot = XERoot

@@ -330,7 +330,7 @@ Class CalculatedParam
         'because it is language and unit dependend. 
         'We look for the label in the function definition xml list and append the value.
 
-        If TypeOf valueEnum Is EnumThresholdType AndAlso DirectCast(valueEnum, EnumThresholdType) = EnumThresholdType.isUnitValue Then
+        If TypeOf valueEnum Is EnumThresholdType AndAlso DirectCast(valueEnum, EnumThresholdType) = EnumThresholdType.Absolute Then
             Return MyVariables(0).GetUnit.ToString
         End If
         Dim e = From f In XMLDefs.EnumStringsXML.Elements Where f.Name.LocalName = valueEnum.ToString Select f

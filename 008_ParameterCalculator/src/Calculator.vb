@@ -652,6 +652,7 @@ Public Class Calculator
             ' becomes "subject.vsk" and an input that is already .vsk is overwritten. Save is
             ' reached only if UpdateVSK finishes without throwing.
             vskxe.Save(IO.Path.Combine(IO.Path.GetDirectoryName(SubjectPath), IO.Path.GetFileNameWithoutExtension(SubjectPath) + ".vsk"))
+            Return True
 
         Catch ex As Exception
             Globals.Log.Add("Failed to update subject: """ & IO.Path.GetFileNameWithoutExtension(SubjectPath) & """. Message: " & ex.Message, ELogLevel.ERROR_ExceptionThrown)
@@ -953,14 +954,14 @@ Public Class Calculator
                 Case Globals.VariableType.CalculatedVariable
 
                 Case Globals.VariableType.InputParameter
-                    AddToLog(selectedVariable.Label & ": " & GlobalUtilities.Utils.GetString4(DirectCast(selectedVariable, InputParameter).GetValue().GetValue(selectedVariable.OutputUnit)), ELogLevel.Info)
+                    AddToLog(selectedVariable.Label & ": " & GlobalUtilities.Utils.GetString4(DirectCast(selectedVariable, InputParameter).GetValue(0).GetValue(selectedVariable.OutputUnit)), ELogLevel.Info)
 
                 Case Globals.VariableType.CalculatedParameter
                     Dim msg As String = ""
                     Dim parameter As CalculatedParam = DirectCast(selectedVariable, CalculatedParam)
 
                     ' Re-calculate the parameter
-                    parameter.Calculate()
+                    parameter.Calculate(Nothing)
 
                     ' Save Parameter Variables in the XMP name
                     Globals.CurrentTrial.SaveXMP()

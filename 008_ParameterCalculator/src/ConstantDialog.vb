@@ -299,7 +299,7 @@ Public Class ConstantDialog
       Try
          ParameterNameTextBox.Text = CStr(SubjectMeasurementCB.SelectedItem)
 
-         ValueTB.Text = CurrentTrial(CStr(SubjectMeasurementCB.SelectedItem)).ToString(Globalization.NumberFormatInfo.InvariantInfo)
+         ValueTB.Text = CurrentTrial.SubjectMeasurementValues(CStr(SubjectMeasurementCB.SelectedItem)).ToString(Globalization.NumberFormatInfo.InvariantInfo)
 
          ' The type is set after the value text. Its handler rebuilds the value as a Number from
          ' the current value string and enables QuantityCombo, so the guessed quantity below can

@@ -190,7 +190,7 @@ Friend Class DefinePointPlaneLineIntersection
 
         ' The first column is -V. The other two columns are nonzero vectors perpendicular to N, so
         ' the first entry of the solution is t.
-        Dim m As Media3D.Matrix3D = Media3D.Matrix3D.Identity
+        Dim m As System.Windows.Media.Media3D.Matrix3D = System.Windows.Media.Media3D.Matrix3D.Identity
         m.M11 = -V.X : m.M21 = -V.Y : m.M31 = -V.Z
         ' The general columns (0,Nz,-Ny) and (-Nz,0,Nx) collapse to zero when N lies on the X or Y
         ' axis, so those two cases use separate columns.
@@ -209,7 +209,7 @@ Friend Class DefinePointPlaneLineIntersection
         Catch ex As System.Exception
             Return New Point(Double.NaN, Double.NaN, Double.NaN)
         End Try
-        Dim P0Pt = New Media3D.Vector3D(Pt.X - P0.X, Pt.Y - P0.Y, Pt.Z - P0.Z)
+        Dim P0Pt = New System.Windows.Media.Media3D.Vector3D(Pt.X - P0.X, Pt.Y - P0.Y, Pt.Z - P0.Z)
         ' First row of the inverse times (Pt - P0), which gives t.
         Dim t = m.M11 * P0Pt.X + m.M12 * P0Pt.Y + m.M13 * P0Pt.Z
         Return New Point(Pt.X + t * V.X, Pt.Y + t * V.Y, Pt.Z + t * V.Z)

@@ -72,9 +72,9 @@ Module Functions
         FunctionFactory.Add(New RotateToSegment)
         FunctionFactory.Add(New RotateFromSegment)
 
-        FunctionFactory.Add(New PointSpeed)
-        FunctionFactory.Add(New PointSpeed5)
-        FunctionFactory.Add(New PointAcceleration)
+        FunctionFactory.Add(New PointSpeed(BaseUnit.Speed))
+        FunctionFactory.Add(New PointSpeed5(BaseUnit.Speed))
+        FunctionFactory.Add(New PointAcceleration(BaseUnit.Acceleration))
         FunctionFactory.Add(New AngularSpeed)
         FunctionFactory.Add(New AngularSpeed5)
         FunctionFactory.Add(New AngularAcceleration)

@@ -44,6 +44,7 @@ Public Module Globals
       ConstantPoint
       ConstantEulerAngle
       StaticParameter
+      Inputs
    End Enum
 
    Friend Enum EComparisonOperator
@@ -76,6 +77,26 @@ Public Module Globals
       YZX
       ZXY
       ZYX
+   End Enum
+
+   Public Enum ELogLevel
+      Info
+      WARNING
+      ERROR_VariableNotFound
+      ERROR_UnknownType
+      ERROR_ExceptionThrown
+      ERROR_Other
+   End Enum
+
+   Friend Enum EnumEventDefinition
+      ThresholdUp
+      ThresholdDown
+      MaximumValue
+      MinimumValue
+   End Enum
+
+   Friend Enum ELineRotation
+      X
    End Enum
 
    Friend Enum ELineProjection

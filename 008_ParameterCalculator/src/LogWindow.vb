@@ -72,8 +72,8 @@ Partial Friend Class LogWindow
     End Sub
 
     Public Sub Add(ByRef str As String, _
-                   ByVal level As ELogLevel, _
-                   ByVal bImmediateOutput As Boolean, _
+                   Optional ByVal level As ELogLevel = ELogLevel.ERROR_ExceptionThrown, _
+                   Optional ByVal bImmediateOutput As Boolean = True, _
                    Optional bNewLine As Boolean = True)
         ' The count rises even when a deferred message is a duplicate and is not stored again.
         MyLogMessageCount(level) += 1

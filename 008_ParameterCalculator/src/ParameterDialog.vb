@@ -6,7 +6,9 @@ Public Class ParameterDialog
         If bCopy Then
             ' A copy is built from the selection, which must be a CalculatedParam.
             Dim obj As CalculatedParam = CType(GetSelectedObject(), CalculatedParam)
-            Return New CalculatedParam(obj)
+            Dim copy As New CalculatedParam
+            copy.ReadXML(obj.SaveXML(False, True))
+            Return copy
         End If
 
         Return New CalculatedParam

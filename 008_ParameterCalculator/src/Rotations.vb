@@ -1046,6 +1046,10 @@ End Class
 Friend Class AngularSpeed
     Inherits PointSpeed
 
+    Sub New()
+        MyBase.New(BaseUnit.AngularSpeed)
+    End Sub
+
     Friend Overrides Function CalcMultiFrame(ByRef argList() As BaseType, ByVal frameOffset As Integer) As BaseType
         ' Angles are derived first, so the inherited table differentiates angles, not
         ' positions.
@@ -1061,6 +1065,10 @@ End Class
 ''' <remarks></remarks>
 Friend Class AngularSpeed5
     Inherits PointSpeed5
+
+    Sub New()
+        MyBase.New(BaseUnit.AngularSpeed)
+    End Sub
 
     Friend Overrides Function CalcMultiFrame(ByRef argList() As BaseType, ByVal frameOffset As Integer) As BaseType
         Dim newlist() As BaseType = GetAngles(argList)
@@ -1120,6 +1128,10 @@ End Class
 ''' </remarks>
 Friend Class AngularAcceleration
     Inherits PointAcceleration
+
+    Sub New()
+        MyBase.New(BaseUnit.AngularAcceleration)
+    End Sub
 
     Friend Overrides Function CalcMultiFrame(ByRef argList() As BaseType, ByVal frameOffset As Integer) As BaseType
         ' As in AngularSpeed: the acceleration table is applied to angles.

@@ -1,4 +1,3 @@
-Imports DataProviderLib.MetadataStructures
 Imports System.IO
 
 ' Contains all information and functions to read information to/from DP and import/export XMP files.
@@ -73,7 +72,7 @@ Friend Class Trial
         For Each var As BaseClassAllVariables In Globals.CurrentVariablesList
             If TypeOf var Is InputParameter Then
                 Dim inputPar As InputParameter = var
-                If inputPar.ParameterType = eParameterType.eConstant Then
+                If inputPar.ParameterType = EParameterType.ConstantParameter Then
                     If MySubjectMeasurements.ContainsKey(var.Label) Then
                         ' The measurement is wrapped in a one-element array because SetValue takes
                         ' an array.

@@ -96,7 +96,7 @@ Friend MustInherit Class VariableBase
   ''' A sample within 0.001 of a whole number snaps to it, e.g. 3.9995 gives 4. Otherwise bFloor
   ''' picks the lower neighbour (3.4 gives 3) and false picks the higher one (3.4 gives 4).
   ''' </summary>
-  Public Function TimeToSample(ByVal time As Single, ByVal bFloor As Boolean) As Integer
+  Public Function TimeToSample(ByVal time As Single, Optional ByVal bFloor As Boolean = False) As Integer
     Dim sampleEst As Double = TimeToSampleSingle(time)
     Dim isample As Double = Math.Round(sampleEst)
     If sampleEst - isample < 0.001 AndAlso isample - sampleEst < 0.001 Then Return CInt(isample)
