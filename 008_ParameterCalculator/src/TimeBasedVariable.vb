@@ -12,29 +12,31 @@ Friend MustInherit Class TimeBasedVariable
     Return True
   End Function
 
-  ' The trial's samples: MyRatio per video frame, so video frame f starts at sample
-  ' (f - 1) * MyRatio + 1, and sample s is at (s - 1) / rate seconds, as the trial's events are.
+  ' The trial's samples, MyRatio per video frame, numbered as the data provider does: MyFirst is
+  ' the number of the sample at time 0 (video frames count from 1, analog samples from 0). Sample s
+  ' is at (s - MyFirst) / rate seconds, as the trial's events are.
   Protected MyDP As DataProviderLib.DataProvider
   Protected MyIndex As Integer
   Protected MyUnitString As String
   Protected MyRatio As Integer = 1
+  Protected MyFirst As Integer = 1
   Public Overrides Function Count() As Integer
     Return GetStopFrame() - GetStartFrame() + 1
   End Function
   Public Overrides Function GetStartFrame() As Integer
-    Return (MyDP.FirstFrame - 1) * MyRatio + 1
+    Return (MyDP.FirstFrame - 1) * MyRatio + MyFirst
   End Function
   Public Overrides Function GetStopFrame() As Integer
-    Return MyDP.LastFrame * MyRatio
+    Return MyDP.LastFrame * MyRatio - 1 + MyFirst
   End Function
   Public Overrides Function GetSampleFrequency() As Double
     Return MyDP.VideoRate * MyRatio
   End Function
   Public Overrides Function TimeToSampleSingle(ByVal time As Single) As Single
-    Return CSng(time * GetSampleFrequency() + 1)
+    Return CSng(time * GetSampleFrequency() + MyFirst)
   End Function
   Public Overrides Function SampleToTime(ByVal sample As Single) As Single
-    Return CSng((sample - 1) / GetSampleFrequency())
+    Return CSng((sample - MyFirst) / GetSampleFrequency())
   End Function
   Public Overrides Function GetStartTime() As Single
     Return SampleToTime(GetStartFrame())
@@ -74,6 +76,7 @@ Friend Class AnalogChannel
     MyIndex = index
     MyUnitString = dp.GetAnalogChannelUnit(index)
     MyRatio = CInt(dp.AnalogRate / dp.VideoRate)
+    MyFirst = 0
   End Sub
   Public Overrides Function GetValue(VideoFrameNumber As Integer, Optional allowCache As Boolean = True) As BaseType
     If VideoFrameNumber < GetStartFrame() OrElse VideoFrameNumber > GetStopFrame() Then Return UnknownType.Unknown
