@@ -153,7 +153,7 @@ Class CalculatedParam
                     ' for functions that need a starting event (MyEventCount = 1) but no end event 
                     If MyFunction.EventCount = 1 Then
                         'Makes sure to only take valid MyEvents(0) events.
-                        If eventList(eventListIndex).IsValid AndAlso MyEvents(0) Is eventList(eventListIndex) Then
+                        If eventList(eventListIndex).IsValid AndAlso MyEvents(0) = eventList(eventListIndex) Then
                             Dim events = New EventClass() {eventList(eventListIndex)}
                             Dim result As BaseType = MyFunction.Calculate(events, rng, MyVariables, MyComponents, MyValue, MyValueEnum)
                             If result.IsValid Then AddSingleEventValue(result, events(0))
@@ -164,8 +164,8 @@ Class CalculatedParam
                         ' EventA and EventB are taken in either order within the range. Only the
                         ' first of each counts until both are found; then both are reset so the
                         ' pair is not calculated again.
-                        If e1 Is Nothing AndAlso MyEvents(0) Is eventList(eventListIndex) Then e1 = eventList(eventListIndex)
-                        If e2 Is Nothing AndAlso MyEvents(1) Is eventList(eventListIndex) Then e2 = eventList(eventListIndex)
+                        If e1 Is Nothing AndAlso MyEvents(0) = eventList(eventListIndex) Then e1 = eventList(eventListIndex)
+                        If e2 Is Nothing AndAlso MyEvents(1) = eventList(eventListIndex) Then e2 = eventList(eventListIndex)
                         If Not e1 Is Nothing AndAlso Not e2 Is Nothing Then
                             'to prevent double calculations
                             Dim events = New EventClass() {e1, e2, UnknownEvent.Unknown, UnknownEvent.Unknown}
@@ -178,10 +178,10 @@ Class CalculatedParam
                         ' for functions that need all possible events (for the whole trial)
                     ElseIf MyFunction.EventCount >= 2 Then
                         'Finds the time were MyEvents(0) is occured.
-                        If e1 Is Nothing AndAlso MyEvents(0) Is eventList(eventListIndex) Then
+                        If e1 Is Nothing AndAlso MyEvents(0) = eventList(eventListIndex) Then
                             e1 = eventList(eventListIndex)
                             'and MyEvents(1) is after it
-                        ElseIf Not e1 Is Nothing AndAlso MyEvents(1) Is eventList(eventListIndex) Then
+                        ElseIf Not e1 Is Nothing AndAlso MyEvents(1) = eventList(eventListIndex) Then
                             Dim e3 As EventClass = UnknownEvent.Unknown
                             Dim e4 As EventClass = UnknownEvent.Unknown
                             If MyFunction.EventCount >= 3 Then
@@ -189,8 +189,8 @@ Class CalculatedParam
                                 ' and closing events. The first occurrence of each is taken, and
                                 ' either stays Unknown if none occurs there.
                                 For ii = eventList.IndexOf(e1) + 1 To eventListIndex - 1
-                                    If Not e3.IsValid AndAlso MyEvents(2) Is eventList(ii) Then e3 = eventList(ii)
-                                    If Not e4.IsValid AndAlso MyEvents(3) Is eventList(ii) Then e4 = eventList(ii)
+                                    If Not e3.IsValid AndAlso MyEvents(2) = eventList(ii) Then e3 = eventList(ii)
+                                    If Not e4.IsValid AndAlso MyEvents(3) = eventList(ii) Then e4 = eventList(ii)
                                 Next
                             End If
                             Dim events = New EventClass() {e1, eventList(eventListIndex), e3, e4}

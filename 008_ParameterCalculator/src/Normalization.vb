@@ -15,19 +15,19 @@ Friend Class NormalizationRange
                 ' each range keeps its first start.
                 If range.MyStartEvent.IsValid Then
                     'We are currently accumulating events, so check for the end
-                    If ev2 Is ev Then
+                    If ev2 = ev Then
                         range.MyEndEvent = ev
                         rangeList.Add(range)
                         range = New NormalizationRange
                         ' When start and end are the same event, this occurrence also opens the
                         ' next range, so repeated occurrences give back-to-back ranges.
-                        If ev1 Is ev Then
+                        If ev1 = ev Then
                             range.MyStartEvent = ev
                         End If
                     End If
                 Else
                     'Not collecting events, so check for start
-                    If ev1 Is ev Then range.MyStartEvent = ev
+                    If ev1 = ev Then range.MyStartEvent = ev
                 End If
             Next
         End If

@@ -361,8 +361,8 @@ Friend Class Trial
         For Each ev As BaseClassAllVariables In Globals.CurrentEventList
             If TypeOf (ev) Is TrialEvent Then
                 Dim tev As TrialEvent = ev
-                ' Internal events are not written back to the recording.
-                If Not tev.MyIsInternal Then
+                ' Internal events, and those read from the recording, are not written back to it.
+                If Not tev.MyIsInternal AndAlso Not MyEvents.Contains(tev) Then
                     MyDP.AddEvent(tev.Type, tev.GetTime, tev.Label)
                     MyStuffToSave = True
                 End If
