@@ -86,7 +86,7 @@ Public Class CalculatorJobTests
             $"<Calculated Label=""Mid"" Function=""DefinePointHalf"">{Arg("A")}{Arg("B")}</Calculated>" &
             $"<Calculated Label=""Dist"" Function=""DistBetween"">{Arg("A")}{Arg("B")}</Calculated>" &
             $"<Calculated Label=""Seg"" Function=""DefineSegmentXZ"">{Arg("O")}{Arg("P")}{Arg("Q")}</Calculated>" &
-            $"<Calculated Label=""Turn"" Function=""EulerAngleXYZ"">{Arg("Lab Coordinate System", "DefaultParameter")}{Arg("Seg", "Calculated")}</Calculated>" &
+            $"<Calculated Label=""Turn"" Function=""EulerAngleXYZ"">{Arg("Seg", "Calculated")}{Arg("Lab Coordinate System", "DefaultParameter")}</Calculated>" &
             $"<Calculated Label=""Toward"" Function=""DefinePointBetween"" WriteToC3D=""True"">{Arg("Offset", "InputParameter")}{Arg("B")}{Arg("A")}</Calculated>" &
             "</VariableScheme>")
         SaveScheme("Event", "Ev", "<EventScheme><CalculatedEvent Label=""Far"" Type=""Custom"" Variable=""Dist"" Definition=""ThresholdUp"" Threshold=""150""/></EventScheme>")
@@ -110,5 +110,68 @@ Public Class CalculatorJobTests
         Assert.Equal({"Left Foot Strike 0.05", "Far 0.12"}, Enumerable.Range(0, dp.EventCount).Select(Function(i) If(dp.GetEventLabel(i) = "Far", "Far", EventNames(dp.GetEventType(i))) & " " & dp.GetEventTime(i)))
         Dim toward = dp.GetTrajectoryPoint(Enumerable.Range(0, dp.TrajectoryCount).First(Function(i) dp.GetTrajectoryName(i) = "Toward"), 13)
         Assert.Equal({38.41, 67.99}, {Math.Round(toward.X, 2), Math.Round(toward.Y, 2)})
+    End Sub
+
+    <Theory, InlineData(Calculator.EExportType.Excel), InlineData(Calculator.EExportType.CSV), InlineData(Calculator.EExportType.TAB)>
+    Public Sub ExportsTheParametersAppendingAcrossTrials(type As Calculator.EExportType)
+        SaveJobSchemes()
+        Dim calc = NewCalculator()
+        Dim file = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".out")
+        Calculator.ExportFilenameExcel = file : Calculator.ExportFilenameCSV = file : Calculator.ExportFilenameTAB = file
+        Calculator.ExportType = type
+        Calculator.DoExportParameters = True
+        Try
+            For i = 1 To 2
+                calc.ExportTrial(Trial())
+                calc.ProcessLastTrial("In;Var;Ev;Par", False)
+            Next
+        Finally
+            Calculator.DoExportParameters = False
+        End Try
+        Dim rows As String()()
+        If type = Calculator.EExportType.Excel Then
+            Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = New Microsoft.Office.Interop.Excel.Application().Workbooks.Open(file).Worksheets(1)
+            rows = Enumerable.Range(1, 6).Select(Function(r) Enumerable.Range(1, 7).Select(Function(c) CStr(sheet.Cells(r, c).Value)).ToArray()).ToArray()
+            Assert.Null(rows(5)(0))
+        Else
+            rows = IO.File.ReadAllLines(file).Select(Function(l) l.Split(If(type = Calculator.EExportType.CSV, ","c, vbTab(0)))).ToArray()
+            Assert.Equal(5, rows.Length)
+        End If
+        Assert.Equal({"SessionPath", "TrialName", "SubjectName", "ParameterName", "RecordType", "Value", "Units"}, rows(0))
+        Assert.Equal({"Walk", "S", "MidX", "Average", "60", "mm"}, rows(4).Skip(1))
+        Assert.Equal(rows(2).Skip(2), rows(4).Skip(2))
+    End Sub
+
+    <Fact>
+    Public Sub UpdatesTheSubjectFileFromAFrame()
+        SaveJobSchemes()
+        Dim calc = NewCalculator()
+        calc.ExportTrial(Trial())
+        Dim vst = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".vst")
+        IO.File.WriteAllText(vst, "<KinematicModel><Skeleton><Segment NAME=""Seg"" BOUNDS="""" PRE-POSITION="""" PRE-ORIENTATION="""">" &
+            "<JointTemplate PRE-POSITION="""" PRE-ORIENTATION="""" TPOSE-MEAN=""""/></Segment></Skeleton>" &
+            "<MarkerSet><Markers><Marker NAME=""A"" STATUS=""required""/><Marker NAME=""Z"" STATUS=""optional""/></Markers>" &
+            "<TargetLocalPointToWorldPoint MARKER=""A"" SEGMENT=""Seg"" POSITION=""""/></MarkerSet></KinematicModel>")
+        Assert.True(calc.GenerateVSK("In;Var", 13, vst))
+        Dim vsk = XDocument.Load(Path.ChangeExtension(vst, ".vsk")).Root
+        Assert.Equal("70.53 -97.08 0.00", vsk...<TargetLocalPointToWorldPoint>.@POSITION)
+        Assert.Equal("0.00 0.00 0.94 0.00 0.00 0.00", vsk...<JointTemplate>.@<TPOSE-MEAN>)
+        Assert.Equal("missing", vsk...<Marker>(1).@STATUS)
+    End Sub
+
+    <Fact>
+    Public Sub GivesTheValuesOfAVariableAndTheTimesOfAnEvent()
+        SaveJobSchemes()
+        Dim calc = NewCalculator()
+        calc.ExportTrial(Trial())
+        calc.LoadSchemes("In", "Var", "Ev", "Par")
+        Dim first, last As Integer
+        Dim dist = calc.GetVariableValues(Globals.GetVariable("Dist", ""), first, last)
+        Assert.Equal({1, 21, 21}, {first, last, dist.Length})
+        Assert.Equal(Math.Sqrt(120 ^ 2 + 100 ^ 2), dist(12).GetValue("mm"), 6)
+        Assert.Equal("<0, 0, 54.0000> deg", calc.GetVariableValue(13, Globals.GetVariable("Turn", "")))
+        Dim far = Globals.GetEvent("Far")
+        Assert.Equal({0.12F}, calc.GetEventTimes(far))
+        Assert.Equal(EEventTypes.Custom, calc.GetEventType(far))
     End Sub
 End Class
