@@ -58,6 +58,14 @@ Friend Module CalcFixture
         Dim dir = Path.Combine(Folder, kind & "Schemes")
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, name & ext(kind)), xml)
+        ReloadSchemes()
+    End Sub
+
+    ''' <summary>A Calculator made before scheme files changed loads its lists again (they reload when empty).</summary>
+    Friend Sub ReloadSchemes()
+        If Calc Is Nothing Then Return
+        InputSchemeList.Clear() : VariableSchemeList.Clear() : EventSchemeList.Clear() : ParamSchemeList.Clear()
+        Calc.GetInputSchemeNames() : Calc.GetVariableSchemeNames() : Calc.GetEventSchemeNames() : Calc.GetParamSchemeNames()
     End Sub
 End Module
 

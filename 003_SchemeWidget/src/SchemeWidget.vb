@@ -373,8 +373,9 @@ Public Class SchemeWidgetClass
 
     Private Sub DropDown_Leave(sender As Object, e As EventArgs) Handles DropDown.Leave
         'Use the styledropdown to mean we've gone into text mode (edit mode) so save any changes
-        If DropDown.DropDownStyle = ComboBoxStyle.DropDown Then
-            ' Leaving the box while naming commits the name without error messages.
+        If DropDown.DropDownStyle = ComboBoxStyle.DropDown AndAlso DropDown.Text <> My.Resources.TypeNameAndEnter Then
+            ' Leaving the box while naming commits the name without error messages. The untouched
+            ' prompt is no name, so Cancel (which takes the focus first) leaves no scheme behind.
             CreateNewScheme(False)
         End If
 

@@ -49,9 +49,10 @@ Friend Class EventClass
     Public Overrides Property Label As String
         Get
             Select Case MyType
-                ' Only these three types show a label set by the user; for every other type a
-                ' stored label is kept but the standard event name is always shown.
-                Case EEventTypes.BeginOfMovement, EEventTypes.EndOfMovingAway, EEventTypes.Custom
+                ' Only these types show a label set by the user (Label: an event known by its label, such
+                ' as a left/right pair); for every other type a stored label is kept but the standard
+                ' event name is always shown.
+                Case EEventTypes.BeginOfMovement, EEventTypes.EndOfMovingAway, EEventTypes.Custom, EEventTypes.Label
                     Return If(String.IsNullOrEmpty(Me.MyLabel), DataProviderFunctions.EventNames(MyType), Me.MyLabel)
                 Case Else
                     Return DataProviderFunctions.EventNames(MyType)

@@ -177,14 +177,14 @@ Public Class EventDialog
 
     Private Sub EventNameTextBox_TextChanged(sender As Object, e As EventArgs) Handles EventNameTextBox.TextChanged
         ' While typing, the name is checked against TemplateEventList. It is written to the object
-        ' only on Leave, after a check against CurrentEventList.
+        ' only on Leave, after the same check.
         EnsureUniqueVariableName(Me.GetSelectedObject, TemplateEventList, EventNameTextBox)
     End Sub
 
     Private Sub EventNameTextBox_TextLeave(sender As Object, e As EventArgs) Handles EventNameTextBox.Leave
         ' The label is committed and the list re-sorted only when the uniqueness check returns
         ' True.
-        If EnsureUniqueVariableName(Me.GetSelectedObject, CurrentEventList, EventNameTextBox) Then
+        If EnsureUniqueVariableName(Me.GetSelectedObject, TemplateEventList, EventNameTextBox) Then
             Me.GetSelectedObject.Label = EventNameTextBox.Text
             UpdateListView()
             SortListView()

@@ -205,7 +205,8 @@ Friend Class GroupParameterDefiner
 
         For i = 0 To VariableListBox.Items.Count - 1
             cVar = CType(VariableListBox.Items(i), VariableBase)
-            xRoot = MyXML.Element(cVar.Label)
+            ' Found by local name, since a label such as "Lab Origin" is no XML name and cannot be asked for.
+            xRoot = MyXML.Elements().FirstOrDefault(Function(x) x.Name.LocalName = cVar.Label)
             VariableListBox.SetItemChecked(i, If(xRoot Is Nothing, False, GetBoolean(xRoot.@Selected, True)))
             If xRoot IsNot Nothing Then
                 For Each x As XElement In xRoot.Elements("Functions").Elements()

@@ -182,7 +182,7 @@ Public Class ParameterDialog
             thisParam = CType(MyListView.SelectedObject, CalculatedParam)
         End If
         For Each par As BaseClassAllVariables In Globals.ParamList
-            If Not par Is Me AndAlso TypeOf par IsNot GroupParam Then
+            If par IsNot thisParam AndAlso TypeOf par IsNot GroupParam Then
                 ParamACombo.Items.Add(par)
                 If (Not thisParam Is Nothing) AndAlso par.Label = thisParam.MyParam1Label Then
                     ' Selecting the stored first parameter raises
@@ -207,7 +207,7 @@ Public Class ParameterDialog
         End If
         For Each par As BaseClassAllVariables In Globals.ParamList
             ' The parameter already chosen as A is left out of B's choices.
-            If Not par Is Me AndAlso par IsNot thisParamA AndAlso TypeOf par IsNot GroupParam Then
+            If par IsNot thisParam AndAlso par IsNot thisParamA AndAlso TypeOf par IsNot GroupParam Then
                 ParamBCombo.Items.Add(par)
                 If (Not thisParam Is Nothing) AndAlso par.Label = thisParam.MyParam2Label Then
                     ParamBCombo.SelectedItem = par

@@ -62,6 +62,7 @@ namespace BrightIdeasSoftware
         ListViewItem tipItem;
         OLVColumn sortColumn;
         SortOrder sortOrder = SortOrder.Ascending;
+        bool sorting;
 
         public List<OLVColumn> AllColumns { get; } = new List<OLVColumn>();
         public bool ShowCommandMenuOnRightClick { get; set; }
@@ -140,6 +141,7 @@ namespace BrightIdeasSoftware
             if (sortColumn == null) return;
             OLVColumn col = sortColumn;
             int sign = sortOrder == SortOrder.Descending ? -1 : 1;
+            sorting = true;
             BeginUpdate();
             Groups.Clear();
             if (col.Groupable)
@@ -157,7 +159,14 @@ namespace BrightIdeasSoftware
             });
             base.Sort();
             EndUpdate();
+            sorting = false;
             AfterSorting?.Invoke(this, new AfterSortingEventArgs());
+        }
+
+        /// <summary>Sorting keeps the selection, so it raises no selection change (Mono's ListView raises two).</summary>
+        protected override void OnSelectedIndexChanged(EventArgs e)
+        {
+            if (!sorting) base.OnSelectedIndexChanged(e);
         }
 
         static int Compare(object a, object b)
