@@ -42,7 +42,7 @@ Friend Module DialogFixture
 
     ''' <summary>As a host does: the Calculator takes the trial and sets the dialog up on the named schemes; the dialog is shown.
     ''' A message box nobody answers is closed after two seconds, and disposing the dialog then fails the test.</summary>
-    Friend Function Open(Of T As DialogBaseClass)(dlg As T, scheme As String) As T
+    Friend Function Open(Of T As DialogBaseClass)(dlg As T, scheme As String, Optional others As String = Nothing) As T
         Dim calc = NewCalculator(), f As New Form With {.Width = 1100, .Height = 750}
         Dim dog As New Timer With {.Interval = 2000}, seen As Form = Nothing, stray As New List(Of String)
         AddHandler dog.Tick, Sub()
@@ -52,7 +52,9 @@ Friend Module DialogFixture
                              End Sub
         dog.Start()
         calc.ExportTrial(Trial())
-        calc.InitDialog(dlg, scheme, scheme, scheme, scheme)
+        Dim s = Enumerable.Repeat(If(others, scheme), 4).ToArray()
+        s(Array.IndexOf({"ConstantDialog", "VariableDialog", "EventDialog", "ParameterDialog"}, dlg.GetType.Name)) = scheme
+        calc.InitDialog(dlg, s(0), s(1), s(2), s(3))
         dlg.Dock = DockStyle.Fill
         f.Controls.Add(dlg)
         AddHandler dlg.Disposed, Sub()
@@ -62,6 +64,10 @@ Friend Module DialogFixture
         f.Show()
         Application.DoEvents()
         Return dlg
+    End Function
+
+    Friend Function Make(kind As String) As DialogBaseClass
+        Return CType(Activator.CreateInstance(GetType(DialogBaseClass).Assembly.GetType("ParameterCalculator." & kind)), DialogBaseClass)
     End Function
 
     Friend Function Btn(sw As Control, name As String) As Button
@@ -130,7 +136,7 @@ Public Class DialogTests
 
     <Theory, InlineData("ConstantDialog", "LeftLen"), InlineData("VariableDialog", "LeftSpan"), InlineData("EventDialog", "LeftFar"), InlineData("ParameterDialog", "LeftMax")>
     Public Sub OpensOnTheCalculatorsTrialWithItsColumnsAndImages(kind As String, item As String)
-        Using d = Open(CType(Activator.CreateInstance(GetType(DialogBaseClass).Assembly.GetType("ParameterCalculator." & kind)), DialogBaseClass), Name)
+        Using d = Open(Make(kind), Name)
             Assert.Equal(Name, d.CurrentScheme)
             Assert.Equal(11, d.ButtonImages.Images.Count)
             Assert.Equal(XMLDefs.ConfigDialogDefinitionXML.Element(kind).<Columns>.Elements.Select(Function(c) c.@Text), d.MyListView.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Text))
@@ -201,7 +207,7 @@ Public Class DialogTests
     End Sub
 
     <Fact>
-    Public Sub BaseSchemeItemsShowGreyAndReadOnlyAndAreNotSaved()
+    Public Sub RowsShowBaseItemsGreyAndReadOnlyMissingOnesRedAnnotationsAsTipsAndGroups()
         SaveScheme("Variable", Name & "b", $"<VariableScheme><Calculated Label=""LeftGap"" Function=""DistBetween"">{Arg("LKNE")}{Arg("LXXX")}</Calculated></VariableScheme>")
         Using d = Open(New VariableDialog, Name & "b")
             d.SW.EnterEditMode()
@@ -222,7 +228,7 @@ Public Class DialogTests
             Assert.Equal({"G", "H", "R", "S"}, d.MyListView.Groups.Cast(Of ListViewGroup).Select(Function(g) g.Header))
             Btn(d.SW, "SaveBtn").PerformClick()
             Dim saved = XDocument.Load(Path.Combine(Folder, "VariableSchemes", Name & "b.VarScheme")).Root
-            Assert.Equal({Name, "LeftGap", "to be found"}, {saved.@BaseScheme, saved.<Calculated>.Single.@Label, saved.<Calculated>.@Annotations})
+            Assert.Equal({"LeftGap", "to be found"}, {saved.<Calculated>.Single.@Label, saved.<Calculated>.@Annotations})
         End Using
     End Sub
     <Fact>
@@ -449,5 +455,34 @@ Public Class DialogTests
             Assert.Equal({"RightSpan", "LeftSpan", "RKNE", "Speed_RKNE", "Speed_LXXX", "Lab Origin"},
                          {"LeftSpan", "RightSpan", "LKNE", "Speed_LKNE", "Speed_LXXX", "Lab Origin"}.Select(AddressOf GetMirrorString))
         End Using
+    End Sub
+    <Theory, InlineData("ConstantDialog", "LeftLen", "RightLen|Constant Parameter|mm|10"),
+        InlineData("EventDialog", "LeftFar", "RightFar|RightSpan crosses 155 absolute value going up."),
+        InlineData("ParameterDialog", "LeftMax", "RightMax|Value: RightSpan max [First Valid Frame,RightFar]|mm|")>
+    Public Sub CopyAndMirrorGiveTheOtherSidesItem(kind As String, item As String, mirrored As String)
+        Using d = Open(Make(kind), Name)
+            d.SW.EnterEditMode()
+            Pick(d, item)
+            d.CopyBtn.PerformClick()
+            d.MirrorBtn.PerformClick()
+            Dim mirror = d.MyListView.SelectedItems(0)
+            Assert.Equal(mirrored, String.Join("|", Row(d, mirror.Text)).Trim)
+            Assert.Equal(d.MyListView.ForeColor, mirror.ForeColor)
+            Assert.NotNull(Row(d, item))
+        End Using
+    End Sub
+
+    <Theory, InlineData("ConstantDialog", "InputParam"), InlineData("VariableDialog", "Variable"), InlineData("EventDialog", "Event"), InlineData("ParameterDialog", "Param")>
+    Public Sub BaseSchemeItemsAreMergedButNotSaved(kind As String, scheme As String)
+        SaveScheme(scheme, Name & "b", "<Scheme/>")
+        Using d = Open(Make(kind), Name & "b", Name)
+            d.SW.EnterEditMode()
+            d.BaseSchemeCombo.SelectedItem = Name
+            Assert.NotEmpty(d.MyListView.Items)
+            Assert.All(d.MyListView.Items.Cast(Of ListViewItem), Sub(i) Assert.Equal(Drawing.Color.DarkGray, i.ForeColor))
+            Btn(d.SW, "SaveBtn").PerformClick()
+        End Using
+        Dim saved = XDocument.Load(Directory.GetFiles(Folder, Name & "b.*", SearchOption.AllDirectories).Single()).Root
+        Assert.Equal({Name, "0"}, {saved.@BaseScheme, saved.Elements.Count.ToString})
     End Sub
 End Class

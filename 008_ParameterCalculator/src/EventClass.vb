@@ -50,9 +50,9 @@ Friend Class EventClass
         Get
             Select Case MyType
                 ' Only these types show a label set by the user (Label: an event known by its label, such
-                ' as a left/right pair); for every other type a stored label is kept but the standard
-                ' event name is always shown.
-                Case EEventTypes.BeginOfMovement, EEventTypes.EndOfMovingAway, EEventTypes.Custom, EEventTypes.Label
+                ' as a left/right pair; Unknown: "?", which GetEvent reads back as no event); for every
+                ' other type a stored label is kept but the standard event name is always shown.
+                Case EEventTypes.BeginOfMovement, EEventTypes.EndOfMovingAway, EEventTypes.Custom, EEventTypes.Label, EEventTypes.Unknown
                     Return If(String.IsNullOrEmpty(Me.MyLabel), DataProviderFunctions.EventNames(MyType), Me.MyLabel)
                 Case Else
                     Return DataProviderFunctions.EventNames(MyType)

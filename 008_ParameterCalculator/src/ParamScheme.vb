@@ -173,8 +173,9 @@ Friend Class ParamScheme
 			l(i).Remove()
 		Next
 
-		'add all calculated parameters
+		'add all calculated parameters (those of the base scheme stay in its own file)
 		For Each e As BaseClassAllVariables In Globals.ParamList
+			If e.FromBaseScheme Then Continue For
 			' Entries for which SaveXML returns Nothing are not written.
 			Dim x = e.SaveXML(False, True)
 			If x IsNot Nothing Then
