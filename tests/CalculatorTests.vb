@@ -2,11 +2,15 @@ Imports System.IO
 Imports DataProviderLib
 Imports ParameterCalculator
 
-''' <summary>Writes a trial, saves schemes where the scheme classes keep them (a temporary folder) and drives the Calculator.</summary>
+''' <summary>
+''' Writes a trial, saves schemes where the scheme classes keep them (a temporary folder) and drives
+''' the Calculator. In the trial A moves along X at 1 m/s from the origin, B stands at (0, 100, 0) and
+''' C at (300, 0, 0); P and Q turn about Z through O by 90 degrees over 0.2 s (100 Hz, frames 1 to 21).
+''' </summary>
 Friend Module CalcFixture
     Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "calc" & Guid.NewGuid().ToString("N"))
 
-    ''' <summary>A float C3D file at 100 Hz, frames 1..n, subject S, markers given as name and point per time (Nothing for a gap).</summary>
+    ''' <summary>A float C3D file at 100 Hz, frames 1..n, subject S, markers given as name and point per time.</summary>
     Friend Function WriteTrial(file As String, n As Integer, ParamArray markers As Tuple(Of String, Func(Of Double, Double()))()) As DataProvider
         Dim prm As New List(Of Byte) From {1, 80, 1, 84}
         Dim ent = Sub(name As String, id As Integer, body As Byte())
@@ -17,7 +21,7 @@ Friend Module CalcFixture
                        Dim len = v.Max(Function(s) s.Length)
                        ent(name, id, New Byte() {255, 2, CByte(len), CByte(v.Length)}.Concat(v.SelectMany(Function(s) Text.Encoding.ASCII.GetBytes(s.PadRight(len)))).Concat({CByte(0)}).ToArray())
                    End Sub
-        ent("POINT", -1, {0}) : strs("LABELS", 1, markers.Select(Function(x) x.Item1).ToArray()) : strs("UNITS", 1, {"mm"})
+        ent("POINT", -1, {0}) : strs("LABELS", 1, markers.Select(Function(x) "S:" & x.Item1).ToArray()) : strs("UNITS", 1, {"mm"})
         ent("SUBJECTS", -2, {0}) : strs("NAMES", 2, {"S"}) : strs("LABEL_PREFIXES", 2, {"S:"})
         Dim h(511) As Byte
         h(0) = 2 : h(1) = 80
@@ -28,8 +32,7 @@ Friend Module CalcFixture
             f.Write(h) : f.Write(prm.ToArray()) : f.Write(New Byte(511 - prm.Count) {})
             For i = 0 To n - 1
                 For Each mk In markers
-                    Dim p = mk.Item2(i / 100)
-                    For Each v In If(p, {0.0, 0, 0, -1}).Concat(If(p Is Nothing, {}, {0.0}))
+                    For Each v In mk.Item2(i / 100).Concat({0.0})
                         f.Write(CSng(v))
                     Next
                 Next
@@ -38,73 +41,84 @@ Friend Module CalcFixture
         Return DataProviderFunctions.CreateDataProvider(file)
     End Function
 
-    Friend Function M(name As String, p As Func(Of Double, Double())) As Tuple(Of String, Func(Of Double, Double()))
-        Return Tuple.Create("S:" & name, p)
+    Private Function M(name As String, p As Func(Of Double, Double())) As Tuple(Of String, Func(Of Double, Double()))
+        Return Tuple.Create(name, p)
     End Function
 
-    Private Calc As Calculator
-
-    ''' <summary>The Calculator, made once with its scheme folders under Folder.</summary>
-    Friend Function NewCalculator() As Calculator
-        GlobalUtilities.Utils.ManufacturerDirectory = Folder
-        If Calc Is Nothing Then Calc = New Calculator : Calc.SetCommandLine()
-        Return Calc
-    End Function
-
-    ''' <summary>Saves a scheme file as the scheme class names it, then lets the Calculator load the schemes again.</summary>
-    Friend Sub SaveScheme(kind As String, name As String, xml As String)
-        GlobalUtilities.Utils.ManufacturerDirectory = Folder
-        Dim ext = New Dictionary(Of String, String) From {{"InputParam", ".InputParamScheme"}, {"Variable", ".VarScheme"}, {"Event", ".EventScheme"}, {"Param", ".ParamScheme"}}
-        Dim dir = Path.Combine(Folder, kind & "Schemes")
-        Directory.CreateDirectory(dir)
-        File.WriteAllText(Path.Combine(dir, name & ext(kind)), xml)
-    End Sub
-End Module
-
-<Collection("Calculator")>
-Public Class CalculatorJobTests
-    ' A moves along X at 1 m/s from the origin, B stands at (0, 100, 0): their distance first exceeds
-    ' 150 mm at 0.12 s (frame 13). P and Q turn about Z through O by 90 degrees over 0.2 s.
-    Private Shared Function Trial() As DataProvider
+    ''' <summary>The trial, with Left Foot Strike events read from the file at the given times.</summary>
+    Friend Function Trial(ParamArray strikes As Single()) As DataProvider
         Dim dir = Path.Combine(Folder, Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim turn = Function(t As Double, a As Double) New Double() {100 * Math.Cos(t * Math.PI / 0.4 + a), 100 * Math.Sin(t * Math.PI / 0.4 + a), 0}
-        Dim dp = WriteTrial(Path.Combine(dir, "Walk.c3d"), 21, M("A", Function(t) {1000 * t, 0, 0}), M("B", Function(t) {0, 100, 0}),
+        Dim dp = WriteTrial(Path.Combine(dir, "Walk.c3d"), 21, M("A", Function(t) {1000 * t, 0, 0}), M("B", Function(t) {0, 100, 0}), M("C", Function(t) {300, 0, 0}),
                             M("O", Function(t) {0, 0, 0}), M("P", Function(t) turn(t, 0)), M("Q", Function(t) turn(t, Math.PI / 2)))
-        dp.AddEvent(EEventTypes.LeftFootStrike, 0.05F, "")
+        For Each s In strikes
+            dp.AddEvent(EEventTypes.LeftFootStrike, s, "")
+        Next
         dp.Save()
         Return DataProviderFunctions.CreateDataProvider(dp.Path)
     End Function
 
-    Private Shared Function Arg(label As String, Optional type As String = "Trajectory") As String
-        Return $"<Variable Label=""{label}"" Type=""{type}"" Factor=""1"" TimeOption=""Continuous""/>"
+    Friend Function Arg(label As String, Optional type As String = "Trajectory", Optional more As String = "") As String
+        Return $"<Variable Label=""{label}"" Type=""{type}"" Factor=""1"" {more}/>"
     End Function
 
-    Private Shared Sub SaveJobSchemes()
-        SaveScheme("InputParam", "In", "<InputScheme><InputParameter Label=""Offset"" Type=""ConstantParameter"" Value=""50 mm"" Unit=""mm""/></InputScheme>")
-        SaveScheme("Variable", "Var", "<VariableScheme>" &
-            $"<Calculated Label=""Mid"" Function=""DefinePointHalf"">{Arg("A")}{Arg("B")}</Calculated>" &
-            $"<Calculated Label=""Dist"" Function=""DistBetween"">{Arg("A")}{Arg("B")}</Calculated>" &
-            $"<Calculated Label=""Seg"" Function=""DefineSegmentXZ"">{Arg("O")}{Arg("P")}{Arg("Q")}</Calculated>" &
-            $"<Calculated Label=""Turn"" Function=""EulerAngleXYZ"">{Arg("Seg", "Calculated")}{Arg("Lab Coordinate System", "DefaultParameter")}</Calculated>" &
-            $"<Calculated Label=""Toward"" Function=""DefinePointBetween"" WriteToC3D=""True"">{Arg("Offset", "InputParameter")}{Arg("B")}{Arg("A")}</Calculated>" &
-            "</VariableScheme>")
-        SaveScheme("Event", "Ev", "<EventScheme><CalculatedEvent Label=""Far"" Type=""Custom"" Variable=""Dist"" Definition=""ThresholdUp"" Threshold=""150""/></EventScheme>")
-        SaveScheme("Param", "Par", "<ParamScheme>" &
-            "<CalculatedParameter Label=""MaxDist"" Function=""MaximumValue"" Variable=""Dist"" EventA=""First Valid Frame"" EventB=""Far"" Unit=""mm""/>" &
-            "<CalculatedParameter Label=""MidX"" Function=""ValueAt"" Variable=""Mid"" Component=""X"" EventA=""Far"" Unit=""mm""/>" &
-            "</ParamScheme>")
-    End Sub
+    Friend Function Calc(label As String, func As String, ParamArray args As String()) As String
+        Return $"<Calculated Label=""{label}"" Function=""{func}"">{String.Concat(args)}</Calculated>"
+    End Function
+
+    Friend Function Param(label As String, func As String, Optional attributes As String = "") As String
+        For Each e In {"EventA=""First Valid Frame""", "EventB=""Last Valid Frame"""}
+            If Not attributes.Contains(e.Substring(0, 7)) Then attributes &= " " & e
+        Next
+        Return $"<CalculatedParameter Label=""{label}"" Function=""{func}"" {attributes}/>"
+    End Function
+
+    Friend ReadOnly JobVariables As String() = {Calc("Mid", "DefinePointHalf", Arg("A"), Arg("B")), Calc("Dist", "DistBetween", Arg("A"), Arg("B")),
+        Calc("Seg", "DefineSegmentXZ", Arg("O"), Arg("P"), Arg("Q")),
+        Calc("Turn", "EulerAngleXYZ", Arg("Seg", "Calculated"), Arg("Lab Coordinate System", "DefaultParameter")),
+        Calc("Toward", "DefinePointBetween", Arg("Offset", "InputParameter"), Arg("B"), Arg("A")).Replace("<Calculated ", "<Calculated WriteToC3D=""True"" ")}
+
+    ''' <summary>Saves the four schemes under one new name, in the files the scheme classes read, and returns the Options string.</summary>
+    Friend Function SaveSchemes(variables As IEnumerable(Of String), events As String, params As String) As String
+        GlobalUtilities.Utils.ManufacturerDirectory = Folder
+        Dim name = Guid.NewGuid().ToString("N")
+        For Each s In {({"InputParam", "InputScheme", "<InputParameter Label=""Offset"" Type=""ConstantParameter"" Value=""50 mm"" Unit=""mm""/>"}),
+                       ({"Variable", "VariableScheme", String.Concat(variables)}), ({"Event", "EventScheme", events}), ({"Param", "ParamScheme", params})}
+            Dim dir = Path.Combine(Folder, s(0) & "Schemes")
+            Directory.CreateDirectory(dir)
+            File.WriteAllText(Path.Combine(dir, name & "." & If(s(0) = "Variable", "Var", s(0)) & "Scheme"), $"<{s(1)}>{s(2)}</{s(1)}>")
+        Next
+        Return String.Join(";", {name, name, name, name})
+    End Function
+
+    ''' <summary>A new Calculator, as a host makes it: it loads the schemes saved so far, and logs to the console.</summary>
+    Friend Function NewCalculator() As Calculator
+        GlobalUtilities.Utils.ManufacturerDirectory = Folder
+        Dim c As New Calculator
+        c.SetCommandLine()
+        Return c
+    End Function
+End Module
+
+<Collection("Calculator")>
+Public Class CalculatorJobTests
+    Private Shared Function SaveJobSchemes() As String
+        Return SaveSchemes(JobVariables, "<CalculatedEvent Label=""Far"" Type=""Custom"" Variable=""Dist"" Definition=""ThresholdUp"" Threshold=""150""/>",
+                           Param("MaxDist", "MaximumValue", "Variable=""Dist"" EventB=""Far"" Unit=""mm""") &
+                           Param("MidX", "ValueAt", "Variable=""Mid"" Component=""X"" EventA=""Far"" Unit=""mm"""))
+    End Function
 
     <Fact>
     Public Sub ProcessesATrialAndSavesTheResultsIntoIt()
-        SaveJobSchemes()
-        Dim dp = Trial()
+        Dim options = SaveJobSchemes()
+        Dim dp = Trial(0.05F)
         Dim calc = NewCalculator()
         calc.ExportTrial(dp)
-        Assert.True(calc.ProcessLastTrial("In;Var;Ev;Par", False))
+        Assert.True(calc.ProcessLastTrial(options, False))
         Assert.True(dp.Save())
         dp = DataProviderFunctions.CreateDataProvider(dp.Path)
+        ' The distance first exceeds 150 mm at 0.12 s.
         Assert.Equal(Math.Sqrt(120 ^ 2 + 100 ^ 2), dp.GetAnalysisParameter("S", "MaxDist"), 3)
         Assert.Equal(60, dp.GetAnalysisParameter("S", "MidX"), 3)
         Assert.Equal({"Left Foot Strike 0.05", "Far 0.12"}, Enumerable.Range(0, dp.EventCount).Select(Function(i) If(dp.GetEventLabel(i) = "Far", "Far", EventNames(dp.GetEventType(i))) & " " & dp.GetEventTime(i)))
@@ -114,7 +128,7 @@ Public Class CalculatorJobTests
 
     <Theory, InlineData(Calculator.EExportType.Excel), InlineData(Calculator.EExportType.CSV), InlineData(Calculator.EExportType.TAB)>
     Public Sub ExportsTheParametersAppendingAcrossTrials(type As Calculator.EExportType)
-        SaveJobSchemes()
+        Dim options = SaveJobSchemes()
         Dim calc = NewCalculator()
         Dim file = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".out")
         Calculator.ExportFilenameExcel = file : Calculator.ExportFilenameCSV = file : Calculator.ExportFilenameTAB = file
@@ -123,7 +137,7 @@ Public Class CalculatorJobTests
         Try
             For i = 1 To 2
                 calc.ExportTrial(Trial())
-                calc.ProcessLastTrial("In;Var;Ev;Par", False)
+                calc.ProcessLastTrial(options, False)
             Next
         Finally
             Calculator.DoExportParameters = False
@@ -144,7 +158,7 @@ Public Class CalculatorJobTests
 
     <Fact>
     Public Sub UpdatesTheSubjectFileFromAFrame()
-        SaveJobSchemes()
+        Dim options = SaveJobSchemes().Substring(0, 65)
         Dim calc = NewCalculator()
         calc.ExportTrial(Trial())
         Dim vst = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".vst")
@@ -152,8 +166,9 @@ Public Class CalculatorJobTests
             "<JointTemplate PRE-POSITION="""" PRE-ORIENTATION="""" TPOSE-MEAN=""""/></Segment></Skeleton>" &
             "<MarkerSet><Markers><Marker NAME=""A"" STATUS=""required""/><Marker NAME=""Z"" STATUS=""optional""/></Markers>" &
             "<TargetLocalPointToWorldPoint MARKER=""A"" SEGMENT=""Seg"" POSITION=""""/></MarkerSet></KinematicModel>")
-        Assert.True(calc.GenerateVSK("In;Var", 13, vst))
+        Assert.True(calc.GenerateVSK(options, 13, vst))
         Dim vsk = XDocument.Load(Path.ChangeExtension(vst, ".vsk")).Root
+        ' At 0.12 s the segment has turned 54 degrees (0.94 rad) about Z, and A is at (120, 0, 0).
         Assert.Equal("70.53 -97.08 0.00", vsk...<TargetLocalPointToWorldPoint>.@POSITION)
         Assert.Equal("0.00 0.00 0.94 0.00 0.00 0.00", vsk...<JointTemplate>.@<TPOSE-MEAN>)
         Assert.Equal("missing", vsk...<Marker>(1).@STATUS)
@@ -161,10 +176,10 @@ Public Class CalculatorJobTests
 
     <Fact>
     Public Sub GivesTheValuesOfAVariableAndTheTimesOfAnEvent()
-        SaveJobSchemes()
+        Dim names = SaveJobSchemes().Split(";"c)
         Dim calc = NewCalculator()
         calc.ExportTrial(Trial())
-        calc.LoadSchemes("In", "Var", "Ev", "Par")
+        calc.LoadSchemes(names(0), names(1), names(2), names(3))
         Dim first, last As Integer
         Dim dist = calc.GetVariableValues(Globals.GetVariable("Dist", ""), first, last)
         Assert.Equal({1, 21, 21}, {first, last, dist.Length})
