@@ -50,13 +50,31 @@ Friend Module CalcFixture
         Dim dir = Path.Combine(Folder, Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim turn = Function(t As Double, a As Double) New Double() {100 * Math.Cos(t * Math.PI / 0.4 + a), 100 * Math.Sin(t * Math.PI / 0.4 + a), 0}
+        Dim t1 = Axes("ZYX", 40, 30, 20), t2 = Axes("XYZ", 20, 30, 40)
         Dim dp = WriteTrial(Path.Combine(dir, "Walk.c3d"), 21, M("A", Function(t) {1000 * t, 0, 0}), M("B", Function(t) {0, 100, 0}), M("C", Function(t) {300, 0, 0}),
-                            M("O", Function(t) {0, 0, 0}), M("P", Function(t) turn(t, 0)), M("Q", Function(t) turn(t, Math.PI / 2)))
+                            M("D", Function(t) {100, 0, 0}), M("O", Function(t) {0, 0, 0}), M("P", Function(t) turn(t, 0)), M("Q", Function(t) turn(t, Math.PI / 2)),
+                            M("P1", Function(t) t1(0)), M("Q1", Function(t) t1(1)), M("P2", Function(t) t2(0)), M("Q2", Function(t) t2(1)))
         For Each s In strikes
             dp.AddEvent(EEventTypes.LeftFootStrike, s, "")
         Next
         dp.Save()
         Return DataProviderFunctions.CreateDataProvider(dp.Path)
+    End Function
+
+    ''' <summary>The X and Y axes (times 100) of R = R1(a1) R2(a2) R3(a3), rotations about the axes named in order, in degrees.</summary>
+    Friend Function Axes(order As String, ParamArray deg As Double()) As Double()()
+        Dim r = New Double(,) {{1, 0, 0}, {0, 1, 0}, {0, 0, 1}}
+        For k = 0 To 2
+            Dim i = "XYZ".IndexOf(order(k)), j = (i + 1) Mod 3, l = (i + 2) Mod 3, a = deg(k) * Math.PI / 180
+            Dim e(2, 2) As Double
+            e(i, i) = 1 : e(j, j) = Math.Cos(a) : e(l, l) = Math.Cos(a) : e(l, j) = Math.Sin(a) : e(j, l) = -Math.Sin(a)
+            Dim p(2, 2) As Double
+            For x = 0 To 8
+                p(x \ 3, x Mod 3) = Enumerable.Range(0, 3).Sum(Function(y) r(x \ 3, y) * e(y, x Mod 3))
+            Next
+            r = p
+        Next
+        Return {({100 * r(0, 0), 100 * r(1, 0), 100 * r(2, 0)}), ({100 * r(0, 1), 100 * r(1, 1), 100 * r(2, 1)})}
     End Function
 
     Friend Function Arg(label As String, Optional type As String = "Trajectory", Optional more As String = "") As String
@@ -188,5 +206,103 @@ Public Class CalculatorJobTests
         Dim far = Globals.GetEvent("Far")
         Assert.Equal({0.12F}, calc.GetEventTimes(far))
         Assert.Equal(EEventTypes.Custom, calc.GetEventType(far))
+    End Sub
+End Class
+
+<Collection("Calculator")>
+Public Class CalculatorRuleTests
+    Private Shared Function Timed(label As String, timeOption As String) As String
+        Return Arg(label, "Trajectory", $"TimeOption=""{timeOption}"" Event=""Left Foot Strike""")
+    End Function
+
+    ''' <summary>Processes the trial (Left Foot Strike read at 0.05, 0.10 and 0.15 s) through the rule schemes.</summary>
+    Private Shared Sub Process()
+        Dim options = SaveSchemes(JobVariables.Concat({Calc("DistC", "DistBetween", Arg("A"), Arg("C")), Calc("DistD", "DistBetween", Arg("A"), Arg("D")),
+                Calc("Speed", "PointSpeed", Arg("A")), Calc("Accel", "PointAcceleration", Arg("A")), Calc("Spin", "AngularSpeed", Arg("Turn", "Calculated")),
+                Calc("Local", "TransLocal", Arg("A"), Arg("Seg", "Calculated")), Calc("Peak", "DistBetween", Timed("A", "MaxBetween"), Arg("B")),
+                Calc("Tilt1", "DefineSegmentXZ", Arg("O"), Arg("P1"), Arg("Q1")), Calc("Tilt2", "DefineSegmentXZ", Arg("O"), Arg("P2"), Arg("Q2")),
+                Calc("E1", "EulerAngleXYZ", Arg("Tilt1", "Calculated"), Arg("Lab Coordinate System", "DefaultParameter")),
+                Calc("E2", "EulerAngleZYX", Arg("Tilt2", "Calculated"), Arg("Lab Coordinate System", "DefaultParameter"))}),
+            "<CalculatedEvent Label=""Far"" Type=""Custom"" Variable=""Dist"" Definition=""ThresholdUp"" Threshold=""150""/>" &
+            "<CalculatedEvent Label=""Near"" Type=""Custom"" Variable=""DistC"" Definition=""ThresholdDown"" Threshold=""150""/>" &
+            "<CalculatedEvent Label=""Low"" Type=""Custom"" Variable=""DistD"" Definition=""MinimumValue""/>" &
+            "<CalculatedEvent Label=""Rise"" Type=""Custom"" Variable=""DistD"" Definition=""ThresholdUp"" Threshold=""35"" BetweenEventsStart=""Low"" BetweenEventsStop=""Last Valid Frame""/>",
+            Param("Stance", "Duration", "EventA=""Far"" EventB=""Near"" Unit=""s""") & Param("LowAt", "TimeOfMin", "Variable=""DistD"" Unit=""s""") &
+            Param("FarAt", "TimeOf", "EventA=""Far"" StartEvent=""First Valid Frame"" EndEvent=""Last Valid Frame"" Unit=""%""") &
+            Param("Mean", "Average", "Variable=""DistD"" EventA=""Low"" EventB=""Rise"" Unit=""mm""") &
+            Param("Over", "TimeOverThreshold", "Variable=""DistC"" Value=""50"" ValueEnum=""RelativeCycleMax"" Unit=""s""") &
+            Param("InSeg", "AverageLocalCoordinates", "Variable=""A"" Variable2=""Seg"" Unit=""mm"""))
+        Dim calculator = NewCalculator()
+        calculator.ExportTrial(Trial(0.05F, 0.1F, 0.15F))
+        calculator.ProcessLastTrial(options, False)
+    End Sub
+
+    Private Shared Function At(label As String, frame As Integer) As String
+        Return Globals.GetVariable(label, "").GetValue(frame).GetValueString(False)
+    End Function
+
+    Private Shared Function Values(label As String) As Double()
+        Dim p = CType(Globals.ParamList.First(Function(x) x.Label = label), ParamClass)
+        Return p.GetValues().Select(Function(v) Math.Round(v.GetValue(p.OutputUnit), 4)).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ConvertsUnits()
+        NewCalculator()
+        Assert.Equal(20.0, BaseUnit.GetUnit("cm").ConvertFrom(2, "cm"))
+        Assert.Equal(180.0, BaseUnit.GetUnit("rad").ConvertFrom(Math.PI, "rad"), 5)
+        Assert.Equal(50.0, New Percentage(0.5).GetValue("%"))
+        Assert.Equal(50.0, New UnitlessNumber(0.5).GetValue("%"))
+        Assert.Same(BaseUnit.Speed, BaseUnit.Length.Div(BaseUnit.Time))
+        Assert.Same(BaseUnit.Length, BaseUnit.Length.Mult(BaseUnit.Percent))
+    End Sub
+
+    <Fact>
+    Public Sub DecomposesRotationsInTheAskedOrder()
+        Process()
+        Assert.Equal("20.00 30.00 40.00", At("E1", 1))
+        Assert.Equal("40.00 30.00 20.00", At("E2", 1))
+    End Sub
+
+    <Fact>
+    Public Sub ComputesPointSegmentAndDerivativeFunctions()
+        Process()
+        Assert.Equal("70.53 -97.08 0.00", At("Local", 13))
+        Assert.Equal("1000.00 0.00 0.00", At("Speed", 11))
+        Assert.Equal("0.00 0.00 0.00", At("Accel", 11))
+        Assert.Equal("0.00 0.00 450.00", At("Spin", 11))
+        ' At 0.06 s the window runs from the strike before (0.05 s) to the next one (0.10 s), where A is farthest.
+        Assert.Equal(Math.Sqrt(2) * 100, Globals.GetVariable("Peak", "").GetValue(7).GetValue("mm"), 6)
+    End Sub
+
+    <Fact>
+    Public Sub DetectsEvents()
+        Process()
+        Dim times = Globals.CurrentEventList.OfType(Of TrialEvent).Where(Function(e) e.Type = EEventTypes.Custom).Select(Function(e) e.Label & " " & e.GetTime())
+        Assert.Equal({"Low 0.1", "Far 0.12", "Rise 0.14", "Near 0.16"}, times)
+    End Sub
+
+    <Fact>
+    Public Sub ComputesParametersBetweenEvents()
+        Process()
+        Assert.Equal({0.04}, Values("Stance"))
+        Assert.Equal({0.1}, Values("LowAt"))
+        Assert.Equal({60.0}, Values("FarAt"))
+        Assert.Equal({20.0}, Values("Mean"))
+        ' Above half the distance's maximum (150 of 300 mm) until 0.15 s.
+        Assert.Equal({0.15}, Values("Over"))
+        Dim local = Enumerable.Range(0, 21).Select(Function(i) 10.0 * i * Math.Cos(i * Math.PI / 40)).Average()
+        Assert.Equal(local, CType(Globals.ParamList.First(Function(x) x.Label = "InSeg"), ParamClass).GetValues()(0).GetPoint().X, 4)
+    End Sub
+    <Fact>
+    Public Sub SavesASchemeWithoutItsBaseSchemeEntries()
+        Dim base = SaveSchemes({}, "", Param("Stance", "Duration", "Unit=""s""")).Split(";"c)(3)
+        Dim own = SaveSchemes({}, "", Param("Again", "Duration", "Unit=""s""")).Split(";"c)(3)
+        Dim file = Path.Combine(Folder, "ParamSchemes", own & ".ParamScheme")
+        IO.File.WriteAllText(file, IO.File.ReadAllText(file).Replace("<ParamScheme>", $"<ParamScheme BaseScheme=""{base}"">"))
+        NewCalculator().LoadSchemes("", "", "", own)
+        Assert.Equal(2, Globals.ParamList.Count)
+        Globals.ParamSchemeList.GetScheme(own).Save()
+        Assert.Equal({"Again"}, XDocument.Load(file).Root.Elements().Select(Function(e) e.@Label))
     End Sub
 End Class

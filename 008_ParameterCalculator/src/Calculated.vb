@@ -448,7 +448,7 @@ Friend Class Calculated
                                         Dim eventTime As Single = CType(CurrentEventList.Item(i), EventClass).GetTime
                                         If eventTime <= currentTime Then
                                             FirstEvent = CType(CurrentEventList.Item(i), EventClass)
-                                        ElseIf eventTime > currentTime Then
+                                        ElseIf eventTime > currentTime AndAlso Not LastEvent.IsValid Then
                                             LastEvent = CType(CurrentEventList.Item(i), EventClass)
                                         End If
                                     End If

@@ -331,7 +331,8 @@ Friend MustInherit Class ThresholdBase
         minRangeY = Double.MaxValue
         maxRangeY = Double.MinValue
         For i As Integer = startSample To endSample
-            If localCopy(i) < minRangeY Then minRangeY = localCopy(i) Else If localCopy(i) > maxRangeY Then maxRangeY = localCopy(i)
+            If localCopy(i) < minRangeY Then minRangeY = localCopy(i)
+            If localCopy(i) > maxRangeY Then maxRangeY = localCopy(i)
 
         Next
         ''check threshold
@@ -641,8 +642,8 @@ Friend Class AverageLocalCoordinates
                     ElseIf TypeOf cBT Is Segment Then
                         returnVal = New Segment
                     End If
-                    returnVal.AddToAverage(cBT)
                 End If
+                If cBT.IsValid Then returnVal.AddToAverage(cBT)
             Next
             Return returnVal
         Catch e As Exception

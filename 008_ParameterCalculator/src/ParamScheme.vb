@@ -175,9 +175,9 @@ Friend Class ParamScheme
 
 		'add all calculated parameters
 		For Each e As BaseClassAllVariables In Globals.ParamList
-			' Entries for which SaveXML returns Nothing are not written.
+			' Entries for which SaveXML returns Nothing, and those of the base scheme, are not written.
 			Dim x = e.SaveXML(False, True)
-			If x IsNot Nothing Then
+			If x IsNot Nothing AndAlso Not e.FromBaseScheme Then
 				xmlroot.Add(x)
 			End If
 		Next

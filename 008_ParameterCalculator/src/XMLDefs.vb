@@ -758,7 +758,7 @@ Module XMLDefs
             New XElement("IdentityUnit",
                     New XAttribute("Desc", "Unitless"),
                     New XAttribute("Unit", ",%"),
-                    New XAttribute("Conv", "1,100")
+                    New XAttribute("Conv", "1,0.01")
                     ),
             New XElement("TimeUnit",
                     New XAttribute("Desc", "Time"),
