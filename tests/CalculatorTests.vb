@@ -70,7 +70,8 @@ Friend Module CalcFixture
             e(i, i) = 1 : e(j, j) = Math.Cos(a) : e(l, l) = Math.Cos(a) : e(l, j) = Math.Sin(a) : e(j, l) = -Math.Sin(a)
             Dim p(2, 2) As Double
             For x = 0 To 8
-                p(x \ 3, x Mod 3) = Enumerable.Range(0, 3).Sum(Function(y) r(x \ 3, y) * e(y, x Mod 3))
+                Dim row = x \ 3, col = x Mod 3
+                p(row, col) = Enumerable.Range(0, 3).Sum(Function(y) r(row, y) * e(y, col))
             Next
             r = p
         Next
