@@ -69,7 +69,7 @@ namespace Workspace
                         VSKMarker vm     = fmodel.GetMarker(i);
                         // Unnamed markers are skipped, so sticks that refer to them find no end
                         // and are left out.
-                        if(vm.Status != VSKMarker.MarkerStatus.UNNAMED)
+                        if(vm.Name != "")
                         {
                             m_MarkerList.Add(new Marker(vm.Name, vm.ColourString, vm.Radius, ref v3d));
                             if(bShowVSKMarkers)

@@ -1,0 +1,4 @@
+// Namespaces that the Workspace files import but take nothing from.
+namespace Utils { }
+namespace VCustControls { }
+namespace Primitive3DSurfaceExtensions { }
