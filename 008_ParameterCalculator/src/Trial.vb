@@ -1,4 +1,3 @@
-Imports DataProviderLib.MetadataStructures
 Imports System.IO
 
 ' Contains all information and functions to read information to/from DP and import/export XMP files.
@@ -73,7 +72,7 @@ Friend Class Trial
         For Each var As BaseClassAllVariables In Globals.CurrentVariablesList
             If TypeOf var Is InputParameter Then
                 Dim inputPar As InputParameter = var
-                If inputPar.ParameterType = eParameterType.eConstant Then
+                If inputPar.ParameterType = EParameterType.ConstantParameter Then
                     If MySubjectMeasurements.ContainsKey(var.Label) Then
                         ' The measurement is wrapped in a one-element array because SetValue takes
                         ' an array.
@@ -362,8 +361,8 @@ Friend Class Trial
         For Each ev As BaseClassAllVariables In Globals.CurrentEventList
             If TypeOf (ev) Is TrialEvent Then
                 Dim tev As TrialEvent = ev
-                ' Internal events are not written back to the recording.
-                If Not tev.MyIsInternal Then
+                ' Internal events, and those read from the recording, are not written back to it.
+                If Not tev.MyIsInternal AndAlso Not MyEvents.Contains(tev) Then
                     MyDP.AddEvent(tev.Type, tev.GetTime, tev.Label)
                     MyStuffToSave = True
                 End If
