@@ -141,22 +141,22 @@ namespace Workspace
                         // Current convention is to use first two rows for each foot from top to bottom, 
                         // and the third row for general events.
 
-                        case EEventTypes.L_Foot_Strike: yPosition = 0; symbolType = 0; break;
-                        case EEventTypes.L_Foot_Off: yPosition = 0; symbolType = 1; break;
-                        case EEventTypes.L_GenEvent: yPosition = 0; symbolType = 2; break;
-                        case EEventTypes.L_CustomEvent: yPosition = 0; symbolType = 3; break;
+                        case EEventTypes.LeftFootStrike: yPosition = 0; symbolType = 0; break;
+                        case EEventTypes.LeftFootOff: yPosition = 0; symbolType = 1; break;
+                        case EEventTypes.LeftGeneral: yPosition = 0; symbolType = 2; break;
+                        case EEventTypes.LeftCustom: yPosition = 0; symbolType = 3; break;
 
-                        case EEventTypes.R_Foot_Strike: yPosition = ActualHeight / 3; symbolType = 0; break;
-                        case EEventTypes.R_Foot_Off: yPosition = ActualHeight / 3; symbolType = 1; break;
-                        case EEventTypes.R_GenEvent: yPosition = ActualHeight / 3; symbolType = 2; break;
-                        case EEventTypes.R_CustomEvent: yPosition = ActualHeight / 3; symbolType = 3; break;
+                        case EEventTypes.RightFootStrike: yPosition = ActualHeight / 3; symbolType = 0; break;
+                        case EEventTypes.RightFootOff: yPosition = ActualHeight / 3; symbolType = 1; break;
+                        case EEventTypes.RightGeneral: yPosition = ActualHeight / 3; symbolType = 2; break;
+                        case EEventTypes.RightCustom: yPosition = ActualHeight / 3; symbolType = 3; break;
 
-                        case EEventTypes.S_Foot_Strike: yPosition = 2 * ActualHeight / 3; symbolType = 0; break;
-                        case EEventTypes.S_Foot_Off: yPosition = 2 * ActualHeight / 3; symbolType = 1; break;
-                        case EEventTypes.S_GenEvent: yPosition = 2 * ActualHeight / 3; symbolType = 2; break;
-                        case EEventTypes.S_CustomEvent: yPosition = 2 * ActualHeight / 3; symbolType = 3; break;
-                            // For C3D.
-                        case EEventTypes.GenEvent: yPosition = 0; symbolType = 3; break;
+                        case EEventTypes.GeneralFootStrike: yPosition = 2 * ActualHeight / 3; symbolType = 0; break;
+                        case EEventTypes.GeneralFootOff: yPosition = 2 * ActualHeight / 3; symbolType = 1; break;
+                        case EEventTypes.GeneralGeneral: yPosition = 2 * ActualHeight / 3; symbolType = 2; break;
+                        case EEventTypes.GeneralCustom: yPosition = 2 * ActualHeight / 3; symbolType = 3; break;
+                            // For C3D events of any other context.
+                        case EEventTypes.None: yPosition = 0; symbolType = 3; break;
                     }
                     // Event types not listed above keep -1 and are skipped.
                     if (yPosition >= 0 && symbolType >= 0)
