@@ -16,6 +16,9 @@ Public Class MainWindow
     Private ReadOnly ExportCycles As New ToolStripMenuItem("Export cycles") With {.CheckOnClick = True}
     Private ReadOnly ExportParameters As New ToolStripMenuItem("Export parameters") With {.CheckOnClick = True, .Checked = Calculator.DoExportParameters}
     Private DataProvider As DataProvider
+    Private CurrentPath As String
+    ' The 3D view (a WorkspaceView), only where WPF can run; late bound so no WPF type is loaded under Mono.
+    Private View As Object
 
     Public Sub New(ByVal trialPath As String)
         Text = "Parameter calculator"
@@ -47,6 +50,7 @@ Public Class MainWindow
             New ToolStripMenuItem("Export to TAB file...", Nothing, Sub() ChooseExportFile(Calculator.EExportType.TAB, "TAB file|*.txt")),
             New ToolStripMenuItem("ProEMG file...", Nothing, AddressOf ProEMGClick)))
         Controls.Add(Tabs)
+        If Type.GetType("Mono.Runtime") Is Nothing Then AddView()
         Controls.Add(LogBox)
         Controls.Add(menu)
         MainMenuStrip = menu
@@ -56,14 +60,24 @@ Public Class MainWindow
 
     ''' <summary>Opens a .c3d file, or with an empty path the live trial, and hands it to the Calculator.</summary>
     Public Sub OpenTrial(ByVal path As String)
+        CurrentPath = path
         Calc.ClearTrials()
         DataProvider = DataProviderFunctions.CreateDataProvider(path)
         If DataProvider Is Nothing Then
             Calc.AddToLog("Cannot open the trial: " & If(path = "", "the live trial", path), ELogLevel.ERROR_Other)
         Else
             Calc.ExportTrial(DataProvider)
+            If View IsNot Nothing Then View.ShowTrial(DataProvider)
         End If
         ShowCurrentDialog()
+    End Sub
+
+    ''' <summary>The 3D view beside the dialog tabs; F5 in it reloads the trial.</summary>
+    Private Sub AddView()
+        Dim pane As New Panel With {.Dock = DockStyle.Right, .Width = 480}
+        Controls.Add(New Splitter With {.Dock = DockStyle.Right})
+        Controls.Add(pane)
+        View = New WorkspaceView(Calc, pane, Sub() OpenTrial(CurrentPath))
     End Sub
 
     Private Sub ShowCurrentDialog()
@@ -116,7 +130,9 @@ Public Class MainWindow
             If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
             Dim frame As Integer
             If Not Integer.TryParse(InputBox("Frame number", "Update subject", If(DataProvider Is Nothing, "1", DataProvider.FirstFrame.ToString())), frame) Then Return
-            Calc.GenerateVSK(SchemeNames(0) & Calc.GetSeparationChar() & SchemeNames(1), frame, dlg.FileName)
+            If Calc.GenerateVSK(SchemeNames(0) & Calc.GetSeparationChar() & SchemeNames(1), frame, dlg.FileName) AndAlso View IsNot Nothing AndAlso DataProvider IsNot Nothing Then
+                View.LoadSubject(IO.Path.ChangeExtension(dlg.FileName, ".vsk"))
+            End If
         End Using
     End Sub
 
