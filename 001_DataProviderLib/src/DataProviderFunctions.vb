@@ -42,8 +42,8 @@ Public Module DataProviderFunctions
     End Structure
 
     ''' <summary>
-    ''' The last three entries, opposite the valid-frame and "None" names, are all empty and so
-    ''' equal one another.
+    ''' The entries opposite the valid-frame and "None" names are all empty and so equal one
+    ''' another. The calculator's kinds after them are General events named by their label.
     ''' </summary>
     Public NexusEvents() As NexusEventName = New NexusEventName() {New NexusEventName("Left", ""), _
                                                                    New NexusEventName("Left", "Foot Strike"), _
@@ -59,7 +59,8 @@ Public Module DataProviderFunctions
                                                                    New NexusEventName("General", "Event"), _
                                                                    New NexusEventName("", ""), _
                                                                    New NexusEventName("", ""), _
-                                                                   New NexusEventName("", "")}
+                                                                   New NexusEventName("", "")}.Concat(
+                                              Enumerable.Repeat(New NexusEventName("General", ""), EventNames.Length - 15)).ToArray()
 
     ''' <summary>
     ''' Valid is False, so BoundingBox.Expand ignores this point instead of pulling the box towards
