@@ -281,6 +281,9 @@ Public Class CalculatorRuleTests
         Process()
         Dim times = Globals.CurrentEventList.OfType(Of TrialEvent).Where(Function(e) e.Type = EEventTypes.Custom).Select(Function(e) e.Label & " " & e.GetTime())
         Assert.Equal({"Low 0.1", "Far 0.12", "Rise 0.14", "Near 0.16"}, times)
+        ' Every kind has its name, which labels the events of kinds without a name of their own.
+        Assert.Equal([Enum].GetValues(GetType(EEventTypes)).Length, EventNames.Length)
+        Assert.Equal("First Valid Frame", Globals.CurrentEventList(0).Label)
     End Sub
 
     <Fact>

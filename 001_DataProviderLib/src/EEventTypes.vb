@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Members number implicitly from 0, so inserting or reordering one renumbers every later
 ''' member. The first fifteen, up to None, are the C3D/Nexus kinds; a default EEventTypes is
-''' LeftCustom, not None. The calculator's kinds follow None, then other names of kinds above.
+''' LeftCustom, not None. The calculator's kinds follow None.
 ''' </summary>
 Public Enum EEventTypes
     LeftCustom
@@ -48,10 +48,4 @@ Public Enum EEventTypes
     Last
     Previous
     Following
-
-    FirstFrame = FirstValidFrame
-    LastFrame = LastValidFrame
-    LE_CUSTOM_EVENT = Custom
-    LE_USER_CUSTOM = Custom
-    LE_CALCULATED_MARKER_EVENT = Calculated
 End Enum

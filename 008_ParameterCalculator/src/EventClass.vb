@@ -31,8 +31,8 @@ Friend Class EventClass
             EventsForDropDownList.Add(New EventClass(EEventTypes.MovementTransition))
             EventsForDropDownList.Add(New EventClass(EEventTypes.MovingAwayTransition))
             EventsForDropDownList.Add(New EventClass(EEventTypes.MovingCloseTransition))
-            EventsForDropDownList.Add(New EventClass(EEventTypes.FirstFrame))
-            EventsForDropDownList.Add(New EventClass(EEventTypes.LastFrame))
+            EventsForDropDownList.Add(New EventClass(EEventTypes.FirstValidFrame))
+            EventsForDropDownList.Add(New EventClass(EEventTypes.LastValidFrame))
         End If
     End Sub
 #End Region
@@ -124,7 +124,7 @@ Friend Class FirstFrameEvent
     Inherits EventClass
 
     Sub New(ByVal time As Double)
-        MyBase.New(EEventTypes.FirstFrame)
+        MyBase.New(EEventTypes.FirstValidFrame)
         ' The time is narrowed to Single, so precision beyond Single is lost.
         Me.MyTime = CSng(time)
     End Sub
@@ -134,7 +134,7 @@ Friend Class LastFrameEvent
     Inherits EventClass
 
     Sub New(ByVal time As Double)
-        MyBase.New(EEventTypes.LastFrame)
+        MyBase.New(EEventTypes.LastValidFrame)
         Me.MyTime = CSng(time)
     End Sub
 End Class

@@ -8,7 +8,7 @@ Public Class EventDialog
         Else
             ' A brand-new item starts as a custom event. A copy is built from the current
             ' selection.
-            NewItem = New CalculatedEvent(EEventTypes.LE_CUSTOM_EVENT)
+            NewItem = New CalculatedEvent(EEventTypes.Custom)
         End If
 
         Return NewItem
@@ -198,9 +198,9 @@ Public Class EventDialog
             cEvent.Type = v.Type
             RefreshListView(True)
 
-            ' Only custom, user custom and calculated marker events take a free name. For the
+            ' Only custom and calculated events take a free name. For the
             ' other types the name box is disabled.
-            If cEvent.Type = EEventTypes.LE_USER_CUSTOM OrElse cEvent.Type = EEventTypes.LE_CUSTOM_EVENT OrElse cEvent.Type = EEventTypes.LE_CALCULATED_MARKER_EVENT Then
+            If cEvent.Type = EEventTypes.Custom OrElse cEvent.Type = EEventTypes.Calculated Then
                 EventNameTextBox.Enabled = True
                 EventNameTextBox.Text = cEvent.Label
             Else
