@@ -111,7 +111,11 @@ Friend Module CalcFixture
         Return String.Join(";", {name, name, name, name})
     End Function
 
-    ''' <summary>A new Calculator, as a host makes it: it loads the schemes saved so far, and logs to the console.</summary>
+    ''' <summary>
+    ''' A new Calculator, as a host makes it: it loads the schemes saved so far, and logs to the console. The scheme
+    ''' folders lie under the program data folder, Utils.ManufacturerDirectory under the common application data;
+    ''' an absolute path there puts them under Folder.
+    ''' </summary>
     Friend Function NewCalculator() As Calculator
         GlobalUtilities.Utils.ManufacturerDirectory = Folder
         Dim c As New Calculator
@@ -177,7 +181,7 @@ Public Class CalculatorJobTests
 
     <Fact>
     Public Sub UpdatesTheSubjectFileFromAFrame()
-        Dim options = SaveJobSchemes().Substring(0, 65)
+        Dim options = String.Join(";", SaveJobSchemes().Split(";"c).Take(2))
         Dim calc = NewCalculator()
         calc.ExportTrial(Trial())
         Dim vst = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".vst")
