@@ -257,6 +257,7 @@ Friend Class Trial
 
                 ' The value is stored as Single, so double precision is lost.
                 MyDP.SetAnalysisParameter(results(i, 2).ToString, results(i, 3).ToString & extension, results(i, 6).ToString, CSng(results(i, 5)))
+                MyStuffToSave = True
 
             End If
         Next
