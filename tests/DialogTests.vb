@@ -32,18 +32,30 @@ Friend Module DialogFixture
 
     ''' <summary>Subject S at 100 Hz, 21 frames: LKNE moves 1000 mm/s and RKNE 1500 mm/s along X, 100 mm either side of the
     ''' ankles; the subject file holds LegLength.</summary>
-    Friend Function Trial() As DataProvider
+    Friend Function Walk() As DataProvider
         Dim dir = Path.Combine(Folder, Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, "S.mp"), "$LegLength = 912.5" & vbLf)
+        Dim M = Function(name As String, p As Func(Of Double, Double())) Tuple.Create(name, p)
         Return WriteTrial(Path.Combine(dir, "Walk.c3d"), 21, M("LKNE", Function(t) {1000 * t, 100, 0}), M("LANK", Function(t) {0, 100, 0}),
                           M("RKNE", Function(t) {1500 * t, -100, 0}), M("RANK", Function(t) {0, -100, 0}))
     End Function
+
+    ''' <summary>Saves a scheme file where the scheme class of that kind reads it; the next Calculator loads it.</summary>
+    Friend Sub SaveScheme(kind As String, name As String, xml As String)
+        Dim dir = Path.Combine(Folder, kind & "Schemes")
+        Directory.CreateDirectory(dir)
+        File.WriteAllText(Path.Combine(dir, name & "." & If(kind = "Variable", "Var", kind) & "Scheme"), xml)
+    End Sub
+
+    ''' <summary>The Calculator the last dialog was opened with.</summary>
+    Friend Host As Calculator
 
     ''' <summary>As a host does: the Calculator takes the trial and sets the dialog up on the named schemes; the dialog is shown.
     ''' A message box nobody answers is closed after two seconds, and disposing the dialog then fails the test.</summary>
     Friend Function Open(Of T As DialogBaseClass)(dlg As T, scheme As String, Optional others As String = Nothing) As T
         Dim calc = NewCalculator(), f As New Form With {.Width = 1100, .Height = 750}
+        Host = calc
         Dim dog As New Timer With {.Interval = 2000}, seen As Form = Nothing, stray As New List(Of String)
         AddHandler dog.Tick, Sub()
                                  Dim box = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(x) x.GetType.Name = "MessageBoxForm")
@@ -51,7 +63,7 @@ Friend Module DialogFixture
                                  seen = box
                              End Sub
         dog.Start()
-        calc.ExportTrial(Trial())
+        calc.ExportTrial(Walk())
         Dim s = Enumerable.Repeat(If(others, scheme), 4).ToArray()
         s(Array.IndexOf({"ConstantDialog", "VariableDialog", "EventDialog", "ParameterDialog"}, dlg.GetType.Name)) = scheme
         calc.InitDialog(dlg, s(0), s(1), s(2), s(3))
@@ -109,10 +121,6 @@ Public Class DialogTests
     Implements IDisposable
     Private ReadOnly Name As String = "D" & Guid.NewGuid().ToString("N")
 
-    Private Shared Function Arg(label As String, Optional type As String = "Trajectory") As String
-        Return $"<Variable Label=""{label}"" Type=""{type}"" Factor=""1"" TimeOption=""Continuous""/>"
-    End Function
-
     ' LeftSpan (1000 mm/s) first exceeds 155 mm at 0.16 s, RightSpan (1500 mm/s) at 0.11 s.
     Public Sub New()
         SaveScheme("InputParam", Name, "<InputScheme><InputParameter Label=""LeftLen"" Type=""ConstantParameter"" Value=""10 mm"" Unit=""mm""/></InputScheme>")
@@ -131,7 +139,6 @@ Public Class DialogTests
         For Each f In Directory.GetFiles(Folder, Name & "*", SearchOption.AllDirectories)
             File.Delete(f)
         Next
-        ReloadSchemes()
     End Sub
 
     <Theory, InlineData("ConstantDialog", "LeftLen"), InlineData("VariableDialog", "LeftSpan"), InlineData("EventDialog", "LeftFar"), InlineData("ParameterDialog", "LeftMax")>
@@ -267,9 +274,8 @@ Public Class DialogTests
             Choose(d.FunctionDropDown, Texts(d.FunctionDropDown).First(Function(f) f.StartsWith("Subtract")))
             Choose(d.V1TypeDropDown, "Point")
             Choose(d.V2TypeDropDown, "Point")
-            Dim calc = NewCalculator()
-            calc.LabelClicked("LKNE")
-            calc.LabelClicked("LANK")
+            Host.LabelClicked("LKNE")
+            Host.LabelClicked("LANK")
             Choose(d.V1CompDropDown, "X")
             Type(d.V1FactorTB, "2")
             d.V2TimeOptionDropDown.SelectedItem = ETimeOptions.Previous
@@ -393,7 +399,7 @@ Public Class DialogTests
             Assert.Equal(8, images)
         End Using
         Dim calc = NewCalculator()
-        calc.ExportTrial(Trial())
+        calc.ExportTrial(Walk())
         Assert.True(calc.ProcessLastTrial($"{Name};{Name};{Name};{Name}", False))
         ' LKNE.X at LeftFar (0.16 s) and RKNE.X at RightFar (0.11 s), and their ratio.
         Dim shown = ParamList.OfType(Of GroupParam).Select(Function(p) p.Label & " " & p.GetValues().Single().GetOutputString(p.OutputUnit).Trim)
@@ -412,14 +418,16 @@ Public Class DialogTests
 
     <Fact>
     Public Sub SelectingRaisesUpdateSelectionAndLogsValues()
-        Dim calc = NewCalculator(), seen As New List(Of String), log As New StringWriter, console = System.Console.Out
-        AddHandler calc.UpdateSelection, Sub(v As Object, ByRef t As Globals.VariableType) seen.Add(If(v Is Nothing, "-", CType(v, BaseClassAllVariables).Label) & " " & t.ToString)
+        Dim seen As New List(Of String), log As New StringWriter, console = System.Console.Out
+        Dim note As Calculator.UpdateSelectionEventHandler = Sub(v As Object, ByRef t As Globals.VariableType) seen.Add(If(v Is Nothing, "-", CType(v, BaseClassAllVariables).Label) & " " & t.ToString)
         System.Console.SetOut(log)
         Try
             Using d = Open(New ConstantDialog, Name)
+                AddHandler Host.UpdateSelection, note
                 Pick(d, "LeftLen")
             End Using
             Using d = Open(New ParameterDialog, Name)
+                AddHandler Host.UpdateSelection, note
                 Pick(d, "LeftMax")
             End Using
         Finally

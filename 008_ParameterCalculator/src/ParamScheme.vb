@@ -173,12 +173,11 @@ Friend Class ParamScheme
 			l(i).Remove()
 		Next
 
-		'add all calculated parameters (those of the base scheme stay in its own file)
+		'add all calculated parameters
 		For Each e As BaseClassAllVariables In Globals.ParamList
-			If e.FromBaseScheme Then Continue For
-			' Entries for which SaveXML returns Nothing are not written.
+			' Entries for which SaveXML returns Nothing, and those of the base scheme, are not written.
 			Dim x = e.SaveXML(False, True)
-			If x IsNot Nothing Then
+			If x IsNot Nothing AndAlso Not e.FromBaseScheme Then
 				xmlroot.Add(x)
 			End If
 		Next
