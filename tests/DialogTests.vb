@@ -124,15 +124,12 @@ Public Class DialogTests
     ' LeftSpan (1000 mm/s) first exceeds 155 mm at 0.16 s, RightSpan (1500 mm/s) at 0.11 s.
     Public Sub New()
         SaveScheme("InputParam", Name, "<InputScheme><InputParameter Label=""LeftLen"" Type=""ConstantParameter"" Value=""10 mm"" Unit=""mm""/></InputScheme>")
-        SaveScheme("Variable", Name, "<VariableScheme>" &
-            $"<Calculated Label=""LeftSpan"" Function=""DistBetween"">{Arg("LKNE")}{Arg("LANK")}</Calculated>" &
-            $"<Calculated Label=""RightSpan"" Function=""DistBetween"">{Arg("RKNE")}{Arg("RANK")}</Calculated>" &
-            $"<Calculated Label=""LeftHalf"" Function=""DefinePointHalf"">{Arg("LKNE")}{Arg("LANK")}</Calculated>" &
-            $"<Calculated Label=""LeftReach"" Function=""DistBetween"">{Arg("LeftHalf", "Calculated")}{Arg("LKNE")}</Calculated></VariableScheme>")
+        SaveScheme("Variable", Name, "<VariableScheme>" & Calc("LeftSpan", "DistBetween", Arg("LKNE"), Arg("LANK")) & Calc("RightSpan", "DistBetween", Arg("RKNE"), Arg("RANK")) &
+            Calc("LeftHalf", "DefinePointHalf", Arg("LKNE"), Arg("LANK")) & Calc("LeftReach", "DistBetween", Arg("LeftHalf", "Calculated"), Arg("LKNE")) & "</VariableScheme>")
         SaveScheme("Event", Name, "<EventScheme>" &
             "<CalculatedEvent Label=""LeftFar"" Type=""Custom"" Variable=""LeftSpan"" Definition=""ThresholdUp"" Threshold=""155""/>" &
             "<CalculatedEvent Label=""RightFar"" Type=""Custom"" Variable=""RightSpan"" Definition=""ThresholdUp"" Threshold=""155""/></EventScheme>")
-        SaveScheme("Param", Name, "<ParamScheme><CalculatedParameter Label=""LeftMax"" Function=""MaximumValue"" Variable=""LeftSpan"" EventA=""First Valid Frame"" EventB=""LeftFar"" Unit=""mm""/></ParamScheme>")
+        SaveScheme("Param", Name, "<ParamScheme>" & Param("LeftMax", "MaximumValue", "Variable=""LeftSpan"" EventB=""LeftFar"" Unit=""mm""") & "</ParamScheme>")
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -150,6 +147,7 @@ Public Class DialogTests
             Assert.NotNull(Row(d, item))
         End Using
     End Sub
+
     <Fact>
     Public Sub SchemeWidgetNamesSavesCancelsSelectsAndDeletesSchemes()
         Using d = Open(New ConstantDialog, Name)
@@ -215,7 +213,7 @@ Public Class DialogTests
 
     <Fact>
     Public Sub RowsShowBaseItemsGreyAndReadOnlyMissingOnesRedAnnotationsAsTipsAndGroups()
-        SaveScheme("Variable", Name & "b", $"<VariableScheme><Calculated Label=""LeftGap"" Function=""DistBetween"">{Arg("LKNE")}{Arg("LXXX")}</Calculated></VariableScheme>")
+        SaveScheme("Variable", Name & "b", "<VariableScheme>" & Calc("LeftGap", "DistBetween", Arg("LKNE"), Arg("LXXX")) & "</VariableScheme>")
         Using d = Open(New VariableDialog, Name & "b")
             d.SW.EnterEditMode()
             Assert.DoesNotContain(Name & "b", Texts(d.BaseSchemeCombo))
@@ -238,6 +236,7 @@ Public Class DialogTests
             Assert.Equal({"LeftGap", "to be found"}, {saved.<Calculated>.Single.@Label, saved.<Calculated>.@Annotations})
         End Using
     End Sub
+
     <Fact>
     Public Sub ConstantDialogTakesAMeasurementAndSetsTypeQuantityUnitAndValue()
         Using d = Open(New ConstantDialog, Name)
@@ -368,6 +367,7 @@ Public Class DialogTests
             Assert.Equal({"LeftMax", "LeftAt", "AverageA_EachB"}, {x.@Param1, x.@Param2, x.@ParamTiming})
         End Using
     End Sub
+
     <Fact>
     Public Sub GroupEditorDefinesGroupsThatExpandToLeftRightAndRatioParameters()
         Using d = Open(New ParameterDialog, Name)
@@ -438,6 +438,7 @@ Public Class DialogTests
         Assert.Contains("LeftLen: 10", log.ToString)
         Assert.Contains("LeftMax (mm): 160 mm", log.ToString)
     End Sub
+
     <Fact>
     Public Sub UndoAndRedoStepThroughEditsAndANewEditClearsRedo()
         Using d = Open(New VariableDialog, Name)
@@ -464,6 +465,7 @@ Public Class DialogTests
                          {"LeftSpan", "RightSpan", "LKNE", "Speed_LKNE", "Speed_LXXX", "Lab Origin"}.Select(AddressOf GetMirrorString))
         End Using
     End Sub
+
     <Theory, InlineData("ConstantDialog", "LeftLen", "RightLen|Constant Parameter|mm|10"),
         InlineData("EventDialog", "LeftFar", "RightFar|RightSpan crosses 155 absolute value going up."),
         InlineData("ParameterDialog", "LeftMax", "RightMax|Value: RightSpan max [First Valid Frame,RightFar]|mm|")>
@@ -474,7 +476,7 @@ Public Class DialogTests
             d.CopyBtn.PerformClick()
             d.MirrorBtn.PerformClick()
             Dim mirror = d.MyListView.SelectedItems(0)
-            Assert.Equal(mirrored, String.Join("|", Row(d, mirror.Text)).Trim)
+            Assert.Equal(mirrored, String.Join("|", mirror.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(c) c.Text)).Trim)
             Assert.Equal(d.MyListView.ForeColor, mirror.ForeColor)
             Assert.NotNull(Row(d, item))
         End Using
