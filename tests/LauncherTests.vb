@@ -35,6 +35,7 @@ Public Class LauncherTests
 
     <Fact>
     Public Sub WindowOpensTheTrialWithTheFourSchemeDialogs()
+        GlobalUtilities.Utils.ManufacturerDirectory = Folder
         Dim trialPath = Trial().Path
         Dim dialogs As String() = Nothing, log As String = Nothing
         Dim inspect As EventHandler = Sub(sender, e)
