@@ -1,3 +1,4 @@
+Imports DataProviderLib.MetadataStructures
 Imports System.IO
 
 ' Contains all information and functions to read information to/from DP and import/export XMP files.
