@@ -37,12 +37,16 @@ Public Class LauncherTests
     Public Sub WindowOpensTheTrialWithTheFourSchemeDialogs()
         GlobalUtilities.Utils.ManufacturerDirectory = Folder
         Dim trialPath = Trial().Path
-        Dim dialogs As String() = Nothing, log As String = Nothing
+        Dim dialogs As String() = Nothing, log As String = Nothing, listBottom As Integer, addTop As Integer
         Dim inspect As EventHandler = Sub(sender, e)
                                           Dim window = Application.OpenForms.OfType(Of MainWindow)().FirstOrDefault()
                                           If window Is Nothing OrElse dialogs IsNot Nothing Then Return
                                           dialogs = window.Controls.OfType(Of TabControl)().Single().TabPages.Cast(Of TabPage)().Select(Function(p) p.Controls(0).GetType().Name).ToArray()
                                           log = window.Controls.OfType(Of RichTextBox)().Single().Text
+                                          ' The first tab's dialog is laid out while the window is built: its list must end above its Add button.
+                                          Dim first = window.Controls.OfType(Of TabControl)().Single().TabPages(0).Controls(0)
+                                          listBottom = first.Controls.Find("MyListView", True)(0).Bottom
+                                          addTop = first.Controls.Find("AddBtn", True)(0).Top
                                           window.Close()
                                       End Sub
         AddHandler Application.Idle, inspect
@@ -53,6 +57,7 @@ Public Class LauncherTests
         End Try
         Assert.Equal({"ConstantDialog", "VariableDialog", "EventDialog", "ParameterDialog"}, dialogs)
         Assert.DoesNotContain("Cannot open", log)
+        Assert.True(listBottom < addTop, $"The list ends at {listBottom}, below the Add button at {addTop}.")
     End Sub
 
 End Class

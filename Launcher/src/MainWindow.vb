@@ -26,7 +26,6 @@ Public Class MainWindow
         Dim titles As String() = {"Input parameters", "Variables", "Events", "Parameters"}
         For i As Integer = 0 To 3
             Dim page As New TabPage(titles(i))
-            Dialogs(i).Dock = DockStyle.Fill
             page.Controls.Add(Dialogs(i))
             Tabs.TabPages.Add(page)
         Next
@@ -78,6 +77,17 @@ Public Class MainWindow
         Controls.Add(New Splitter With {.Dock = DockStyle.Right})
         Controls.Add(pane)
         View = New WorkspaceView(Calc, pane, Sub() OpenTrial(CurrentPath))
+    End Sub
+
+    ''' <summary>
+    ''' The dialogs fill their pages only once the window has its size: under Mono the visible page's dialog
+    ''' would otherwise get its handle while the page is at its default size, and keep that layout.
+    ''' </summary>
+    Protected Overrides Sub OnLoad(e As EventArgs)
+        For Each dialog As DialogBaseClass In Dialogs
+            dialog.Dock = DockStyle.Fill
+        Next
+        MyBase.OnLoad(e)
     End Sub
 
     Private Sub ShowCurrentDialog()
