@@ -54,19 +54,19 @@ Public Class DataProviderC3DTests
         End Using
     End Sub
 
-    ''' <summary>Frames 3 to 5 at 100 Hz: LASI has a gap at frame 3; two analog channels at 1000 Hz hold raw sample numbers.</summary>
-    Friend Shared Function MakeTrial() As String
+    ''' <summary>Frames 3 to 5 at 100 Hz: LASI has a gap at frame 3; two analog channels at 100 * ratio Hz hold raw sample numbers.</summary>
+    Friend Shared Function MakeTrial(Optional ratio As Integer = 10, Optional subjects As Boolean = True) As String
         Dim path = IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N"), "Walk01.c3d")
         Directory.CreateDirectory(IO.Path.GetDirectoryName(path))
         Dim pts As Single(,,) = {{{0, 0, 0, -1}, {100, 0, 900, 2}, {10, 0, 0, 1}},
                                  {{12.5, 20, 910, 3}, {110, -5, 905, 2}, {11, 0, 0, 1}},
                                  {{13, 21, 915, 3}, {120, -4, 900, 2}, {12, 0, 0, 1}}}
-        Dim analog(29, 1) As Short
-        For s = 0 To 29
+        Dim analog(3 * ratio - 1, 1) As Short
+        For s = 0 To 3 * ratio - 1
             analog(s, 0) = CShort(s + 10)
             analog(s, 1) = CShort(s)
         Next
-        WriteC3D(path, 3, 10, {
+        WriteC3D(path, 3, ratio, {
             New Object() {"POINT", "LABELS", New String() {"Pat01:LASI", "Pat01:RASI", "Pat01:LKneeAngles"}},
             New Object() {"POINT", "UNITS", New String() {"mm"}}, New Object() {"POINT", "ANGLES", New String() {"Pat01:LKneeAngles"}},
             New Object() {"SUBJECTS", "NAMES", New String() {"Pat01"}}, New Object() {"SUBJECTS", "LABEL_PREFIXES", New String() {"Pat01:"}},
@@ -81,7 +81,7 @@ Public Class DataProviderC3DTests
             New Object() {"FORCE_PLATFORM", "USED", New Short() {1}}, New Object() {"FORCE_PLATFORM", "TYPE", New Short() {2}},
             New Object() {"FORCE_PLATFORM", "CORNERS", New Single() {500, 0, 0, 0, 0, 0, 0, 600, 0, 500, 600, 0}},
             New Object() {"FORCE_PLATFORM", "ORIGIN", New Single() {1, 2, -40}},
-            New Object() {"FORCE_PLATFORM", "CHANNEL", New Short() {1, 2, 1, 2, 1, 2}}}, pts, analog)
+            New Object() {"FORCE_PLATFORM", "CHANNEL", New Short() {1, 2, 1, 2, 1, 2}}}.Where(Function(p) subjects OrElse CStr(p(0)) <> "SUBJECTS").ToArray(), pts, analog)
         Return path
     End Function
 
@@ -140,6 +140,12 @@ Public Class DataProviderC3DTests
         Assert.Equal("deg", dp.GetTrajectoryUnit(2))
         Assert.Equal(2.5, dp.GetAnalogData(0, 25), 5)
         Assert.Equal(600.0F, dp.GetForceplate(0).Corners(2, 1))
+    End Sub
+
+    <Fact>
+    Public Sub APathWithoutTheExtensionOpensItsC3DFile()
+        Dim dp = DataProviderFunctions.CreateDataProvider(IO.Path.ChangeExtension(MakeTrial(), Nothing))
+        Assert.Equal({"Walk01", "Pat01"}, {dp.Name, dp.GetSubjectName(0)})
     End Sub
 
     <Fact>

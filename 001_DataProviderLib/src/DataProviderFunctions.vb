@@ -89,9 +89,9 @@ Public Module DataProviderFunctions
                 Return Nothing
             End Try
         ElseIf IO.File.Exists(IO.Path.ChangeExtension(filePath, ".c3d")) Then
-            ' Existence was tested on the path with a .c3d extension ("trial.xyz" checks
-            ' "trial.c3d"), but the path goes on unchanged.
-            Return CreateDataProviderC3D(filePath)
+            ' The path is taken with a .c3d extension, so "trial.xyz" and the trial folder
+            ' "trial" both load "trial.c3d".
+            Return CreateDataProviderC3D(IO.Path.ChangeExtension(filePath, ".c3d"))
         Else
             Return Nothing
         End If
