@@ -61,6 +61,31 @@ Public Class DataProviderNexusTests
     End Sub
 
     <Fact>
+    Public Sub SetTrajectoryKeepsItsStartFrameAndLeavesNoEmptyEntry()
+        Dim path = DataProviderC3DTests.MakeTrial()
+        Dim dp = OpenSession(path)
+        ' Frames 4 and 5 of the trial's 3 to 5; then residuals shorter than the data, which are refused.
+        dp.SetTrajectory("LHipMoment", "Nmm", 4, {21.0F, 22}, {0, 0}, {0, 0}, {0, 0})
+        dp.SetTrajectory("RHipMoment", "Nmm", 3, {1.0F, 2, 3}, {0, 0, 0}, {0, 0, 0}, {0})
+        Assert.Equal(4, dp.TrajectoryCount)
+        Assert.Equal({False, True, True}, dp.GetTrajectoryPoints(3).Select(Function(p) p.Valid))
+        Assert.Equal(21.0, dp.GetTrajectoryPoint(3, 4).X)
+        Assert.True(dp.Save())
+        Dim c3d = DataProviderFunctions.CreateDataProvider(path)
+        Assert.Equal({21.0, 22}, {c3d.GetTrajectoryPoint(3, 4).X, c3d.GetTrajectoryPoint(3, 5).X})
+    End Sub
+
+    <Fact>
+    Public Sub EachSessionGivesItsOwnAnalogRateAndOneWithoutSubjectsOpens()
+        Assert.Equal(1000.0, OpenSession(DataProviderC3DTests.MakeTrial()).AnalogRate)
+        Dim dp = OpenSession(DataProviderC3DTests.MakeTrial(5))
+        Assert.Equal({500.0, 5}, {dp.AnalogRate, dp.AnalogToVideoRatio})
+        dp = OpenSession(DataProviderC3DTests.MakeTrial(subjects:=False))
+        Assert.Equal(0, dp.SubjectCount)
+        Assert.Equal("Fz (Force Plate 1)", dp.GetAnalogChannelName(0))
+    End Sub
+
+    <Fact>
     Public Sub NoSessionGivesNothing()
         Assert.Null(OpenSession(""))
     End Sub

@@ -82,13 +82,14 @@ Public Class DataProviderNexus
         Dim MyNextAnalogIndex As Integer = 0
 
         'Analog Channels from Devices in the session
+        MyAnalogRate = 0
         Dim OutputGetDeviceIDs = MyClient.GetDeviceIDs
         If OutputGetDeviceIDs.Result = ObsaTra.ResultCode.Success Then
             For Each MyDeviceID In OutputGetDeviceIDs.IDs
                 Dim OutputGetDeviceDetails = MyClient.GetDeviceDetails(MyDeviceID)
                 If OutputGetDeviceDetails.Result = ObsaTra.ResultCode.Success Then
-                    ' MyAnalogRate is shared and only ever rises, so it holds the highest device
-                    ' rate seen by any instance across all updates.
+                    ' MyAnalogRate is shared and starts again from 0 on each update, so it holds
+                    ' the highest device rate of the session last read.
                     If OutputGetDeviceDetails.Rate > MyAnalogRate Then MyAnalogRate = OutputGetDeviceDetails.Rate
                     Dim MyDeviceName As String = OutputGetDeviceDetails.Name
                     ' A device without a name is labelled by its type followed by its 1-based
@@ -116,7 +117,7 @@ Public Class DataProviderNexus
 
         'Events, Subject info, Trajectories and Model Outputs
         Dim OutputGetSubjectNames = MyClient.GetSubjectNames
-        If OutputGetSubjectNames.Result = ObsaTra.ResultCode.Success Then
+        If OutputGetSubjectNames.Result = ObsaTra.ResultCode.Success AndAlso OutputGetSubjectNames.Names.Length > 0 Then
             Dim MyIndex As Integer = 0
             Dim ActiveIndex As Integer = 0
             ' The first active subject is taken. If none is active, index 0 stays, so the first
@@ -238,7 +239,7 @@ Public Class DataProviderNexus
         End Sub
 
         'New model outputs (will not exist in the session and need to be created in Nexus)
-        Public Sub New(_name As String, _subjectName As String, _unit As String, _X() As Single, _Y() As Single, _Z() As Single, _R() As Single)
+        Public Sub New(_name As String, _subjectName As String, _unit As String, _first As Integer, _X() As Single, _Y() As Single, _Z() As Single, _R() As Single)
             Name = _name
             SubjectName = _subjectName
 
@@ -248,17 +249,19 @@ Public Class DataProviderNexus
             HasReadUnit = True
             HasReadData = True
 
-            ReDim X(_X.Length - 1)
+            ' _X(0) belongs at index _first of the trial's frames; the frames before it stay invalid
+            ' and those before the trial are dropped.
+            ReDim X(_first + _X.Length - 1)
             ReDim Y(X.Length - 1)
             ReDim Z(X.Length - 1)
             ReDim IsValid(X.Length - 1)
-            For c = 0 To X.Length - 1
-                X(c) = _X(c)
-                Y(c) = _Y(c)
-                Z(c) = _Z(c)
+            For c = Math.Max(0, _first) To X.Length - 1
+                X(c) = _X(c - _first)
+                Y(c) = _Y(c - _first)
+                Z(c) = _Z(c - _first)
                 ' A frame is valid only when X is not NaN and the residual is not -1. _Y, _Z and
                 ' _R must be at least as long as _X.
-                IsValid(c) = (Not Double.IsNaN(X(c)) AndAlso _R(c) <> -1)
+                IsValid(c) = (Not Double.IsNaN(X(c)) AndAlso _R(c - _first) <> -1)
             Next
         End Sub
         Public ReadOnly Property Unit As String
@@ -456,6 +459,7 @@ Public Class DataProviderNexus
             Set(value() As Double)
                 ' Values set here stay local, since Save() writes only events and trajectories.
                 MyValues = value
+                HasReadData = True
             End Set
         End Property
 
@@ -724,6 +728,8 @@ Public Class DataProviderNexus
     End Function
     Public Overrides Sub SetTrajectory(_TrajectoryLabel As String, _unit As String, _startFrame As Integer, ByRef _X() As Single, ByRef _Y() As Single, ByRef _Z() As Single, ByRef _R() As Single)
         Try
+            ' Built before the list grows, so arrays it refuses leave no empty entry.
+            Dim MyTrajectory As New NexusTrajectory(_TrajectoryLabel, MySubject, _unit, _startFrame - MyStartFrame, _X, _Y, _Z, _R)
             ' A String argument cannot bind the generic overload here, so the object overload
             ' calls each element's Equals. That routes to NexusTrajectory.Equals(String).
             Dim MyIndex As Integer = Array.IndexOf(MyTrajectories, _TrajectoryLabel)
@@ -733,7 +739,7 @@ Public Class DataProviderNexus
             End If
             ' An existing trajectory with this name is replaced outright. Its cached session data
             ' is dropped, and the new one always needs saving as a model output.
-            MyTrajectories(MyIndex) = New NexusTrajectory(_TrajectoryLabel, MySubject, _unit, _X, _Y, _Z, _R)
+            MyTrajectories(MyIndex) = MyTrajectory
         Catch ex As Exception
 
         End Try
