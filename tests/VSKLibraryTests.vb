@@ -46,4 +46,39 @@ Public Class VSKLibraryTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ReadsVersion25MarkersUnderACommaDecimalCulture()
+        ' Before version 3 the Marker element carries SEGMENT and POSITION itself.
+        Dim path As String = WriteVsk(
+            "<KinematicModel VERSION=""2.5""><Skeleton><Segment NAME=""Pelvis""/></Skeleton>" &
+            "<MarkerSet><Markers><Marker NAME=""LASI"" SEGMENT=""Pelvis"" POSITION=""10 20 30""/></Markers></MarkerSet></KinematicModel>")
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim vsk As New VSKFile(path)
+            Assert.Equal(1, vsk.GetMarkerCount())
+            Assert.Equal(20.0, vsk.GetMarker("LASI").GlobalPosition.Y, 6)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReadsSignedExponentsBesideParameters()
+        Dim path As String = WriteVsk(
+            "<KinematicModel VERSION=""3.0""><Parameters><Parameter NAME=""Width"" VALUE=""200""/></Parameters>" &
+            "<Skeleton><Segment NAME=""Pelvis""/></Skeleton><MarkerSet><Markers><Marker NAME=""LASI""/></Markers></MarkerSet>" &
+            "<TargetSet><Targets><TargetLocalPointToWorldPoint MARKER=""LASI"" SEGMENT=""Pelvis"" POSITION=""Width 1.5e+2 -2E-1""/></Targets></TargetSet>" &
+            "</KinematicModel>")
+        Try
+            Dim p = New VSKFile(path).GetMarker("LASI").GlobalPosition
+            Assert.Equal(200.0, p.X, 6)
+            Assert.Equal(150.0, p.Y, 6)
+            Assert.Equal(-0.2, p.Z, 6)
+        Finally
+            File.Delete(path)
+        End Try
+    End Sub
+
 End Class

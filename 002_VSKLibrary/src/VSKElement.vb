@@ -75,8 +75,10 @@ Public Class VSKElement
                     End If
                 Else
                     ' Not a parameter, so the full unsplit token is parsed as a number. Any
-                    ' failure here also ends in the empty array.
+                    ' failure here also ends in the empty array. A sign found above is then an
+                    ' exponent's, as in "1.5e-3", already in the number, so no operand is applied.
                     XYZ(i) = Double.Parse(XYZList.Item(i), NumberFormatInfo.InvariantInfo)
+                    o = ""
                 End If
                 Dim offset As Double = 0
                 ' The offset is applied after negation, so "-A*2" is (-A)*2. If there is no

@@ -31,8 +31,9 @@ Public Class VSKFile
                 Dim xRoot As XElement = xmlDoc.Root
                 Dim VskVersion As Double = 0
                 ' A missing or unparsable VERSION is treated as 2.5, which sends the file down the
-                ' pre-3 marker path below.
-                If Double.TryParse(xRoot.@VERSION, VskVersion) = False Then VskVersion = 2.5
+                ' pre-3 marker path below. The version is read with '.' as the decimal separator,
+                ' whatever the machine culture.
+                If Double.TryParse(xRoot.@VERSION, Globalization.NumberStyles.Float, Globalization.NumberFormatInfo.InvariantInfo, VskVersion) = False Then VskVersion = 2.5
 
                 ' Any child of Parameters whose element name contains "Parameter" is read as a
                 ' parameter.
