@@ -79,8 +79,8 @@ Public Class VSKMarker
     ''' </summary>
     Public Sub New(ByRef targetXE As XElement, ByRef markerXE As XElement, ByRef segments As List(Of VSKSegment), parameterlist As List(Of VSKParameter))
         MyBase.New(markerXE)
-        ' Any failure is swallowed, and fields not yet set keep their defaults, such as Radius 0
-        ' and Status MarkerRequired.
+        ' Any failure is swallowed, and fields not yet set keep their defaults, such as Status
+        ' MarkerRequired.
         Try
             ' There is an anomoly between the order of Marker and Target.  Marker includes TYPE and RADIUS attributes
             ' Target includes SEGMENT and POSITION
@@ -91,7 +91,8 @@ Public Class VSKMarker
             MySegment = segments.Find(Function(item As VSKSegment) item.Name = sSegmentAttribute)
 
             'Radius only comes from Marker.  Use the marker's radius if it exists, otherwise the default radius is 12.5mm.
-            MyRadius = Double.Parse(If(markerXE.@RADIUS, "12.5"), NumberFormatInfo.InvariantInfo)
+            ' A radius that is not a number also gives the default, so position and status are still read.
+            If Not Double.TryParse(If(markerXE.@RADIUS, "12.5"), NumberStyles.Float Or NumberStyles.AllowThousands, NumberFormatInfo.InvariantInfo, MyRadius) Then MyRadius = 12.5
 
             ' This bit (getting the position from the marker template if it exists) could just as easily be in the xml data after pre-processing.
 

@@ -34,8 +34,8 @@ Namespace VSKLibrary
 
         Friend Const VSKLIBRARY_VERSION_STRING As String = "1.3"
         Friend Const VSKLIBRARY_COMPANY As String = "Valnebex Motion Systems Ltd"
-        Friend Const VSKLIBRARY_COPYRIGHT As String = "Copyright \x00A9 2019 Valnebex Motion Systems Ltd. All rights reserved."
-        Friend Const VSKLIBRARY_TRADEMARK As String = "Valnebex\x00AE is a registered trademark of ZENRILIA Plc."
+        Friend Const VSKLIBRARY_COPYRIGHT As String = "Copyright © 2019 Valnebex Motion Systems Ltd. All rights reserved."
+        Friend Const VSKLIBRARY_TRADEMARK As String = "Valnebex® is a registered trademark of ZENRILIA Plc."
         Friend Const VSKLIBRARY_PROJECT_NAME As String = "VSKLibrary"
 
         ''' <summary>
