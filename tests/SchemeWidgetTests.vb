@@ -14,4 +14,19 @@ Public Class SchemeWidgetTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EscapeWhileNamingInAnEmptyListReturnsToTheList()
+        ' The list is empty once its last scheme has been deleted.
+        Using form As New Form()
+            Dim widget As New SchemeWidgetClass()
+            form.Controls.Add(widget)
+            form.Show()
+            widget.Initialize(New GlobalUtilities.Schemes.SchemeList(), Nothing, -1)
+            CType(widget.Controls.Find("NewBtn", True)(0), Button).PerformClick()
+            widget.HandleKeyDownPress(New KeyEventArgs(Keys.Escape))
+            Assert.Equal(-1, widget.SelectedIndex)
+            Assert.True(CType(widget.Controls.Find("NewBtn", True)(0), Button).Enabled)
+        End Using
+    End Sub
+
 End Class

@@ -315,7 +315,12 @@ Public Class SchemeWidgetClass
             'If we allow 'Text mode' on the combo drop down, trap to ESC to quit combo and return to valid option
             DropDown.DropDownStyle = ComboBoxStyle.DropDownList
             ' Escape returns to the first entry, not to the one selected before naming started.
-            DropDown.SelectedIndex = 0
+            ' With no entry, the widget is left as a cleared selection leaves it.
+            If DropDown.Items.Count > 0 Then
+                DropDown.SelectedIndex = 0
+            Else
+                DropDown_SelectedIndexChanged(DropDown, EventArgs.Empty)
+            End If
             e.Handled = True
         ElseIf (DropDown.DropDownStyle = ComboBoxStyle.DropDownList) And (e.KeyValue = Keys.Delete) Then
             DeleteScheme()
@@ -335,6 +340,9 @@ Public Class SchemeWidgetClass
                 'Delete it: file and internal list record
                 aScheme.Delete()
                 MySchemeList.RemoveScheme(aScheme)
+                ' No longer the chosen scheme, so the list change below cannot prompt to save it
+                ' and write its file again.
+                LastChosenItem = Nothing
 
                 ' The default item's name is selected next. If no scheme has that name, the first
                 ' entry or no entry is selected.
