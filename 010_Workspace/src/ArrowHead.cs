@@ -26,8 +26,8 @@ namespace Workspace
         }
 
         /// <summary>
-        /// The cone's Y axis is aimed along v, the same way TextRect does it. A zero v or a v along
-        /// Y leaves the axis undefined or zero.
+        /// The cone's Y axis is aimed along v, the same way TextRect does it. A zero v leaves the
+        /// axis undefined; a v along Y gives a zero axis, so X is used for the half turn to -Y.
         /// </summary>
         public void SetPosition(Point3D p, Vector3D v)
         {
@@ -38,6 +38,7 @@ namespace Workspace
             Vector3D axis = new Vector3D();
             axis.X = v.Z;
             axis.Z = -v.X;
+            if (axis.X == 0.0 && axis.Z == 0.0) axis.X = 1.0;
             double angle = Math.Acos(v.Y) * 180.0 / Math.PI;
             m_Rot.CenterX = m_Trans.OffsetX;
             m_Rot.CenterY = m_Trans.OffsetY;

@@ -175,7 +175,8 @@ namespace Workspace
 
         public void SetColour(byte r, byte g, byte b)
         {
-            m_Brush.SetValue(SolidColorBrush.ColorProperty, Color.FromRgb(r, g, b));
+            // The item keeps the transparency it was built with.
+            m_Brush.SetValue(SolidColorBrush.ColorProperty, Color.FromArgb(m_Colour.A, r, g, b));
         }
 
         /// <summary>

@@ -98,6 +98,11 @@ namespace Workspace
                 }
                 catch
                 { 
+                    // A model read in part is dropped, so that the fallback below takes over.
+                    m_MarkerList.ForEach(m => m.Hide());
+                    m_StickList.ForEach(s => s.Hide());
+                    m_MarkerList.Clear();
+                    m_StickList.Clear();
                 }
             }
             // Also reached when the model is missing or fails to load.

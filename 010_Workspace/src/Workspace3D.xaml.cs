@@ -991,14 +991,14 @@ namespace Workspace
                     {
                         staticvalue[j] = values[i][0];
                     }
-                    // Trace colours are chosen by index from m_Colours.
-                    m_GraphPage.AddTrace(name, m_Colours[i], ref staticvalue);
-                    m_FullScreenGraphPage.AddTrace(name, m_Colours[i], ref staticvalue);
+                    // Trace colours are chosen by index from m_Colours, starting again after the last.
+                    m_GraphPage.AddTrace(name, m_Colours[i % m_Colours.Length], ref staticvalue);
+                    m_FullScreenGraphPage.AddTrace(name, m_Colours[i % m_Colours.Length], ref staticvalue);
                 }
                 else
                 {
-                    m_GraphPage.AddTrace(name, m_Colours[i], ref values[i]);
-                    m_FullScreenGraphPage.AddTrace(name, m_Colours[i], ref values[i]);
+                    m_GraphPage.AddTrace(name, m_Colours[i % m_Colours.Length], ref values[i]);
+                    m_FullScreenGraphPage.AddTrace(name, m_Colours[i % m_Colours.Length], ref values[i]);
                 }
             }
             // The horizontal range follows the first series. Static values span the whole trial.
