@@ -313,4 +313,17 @@ Public Class CalculatorRuleTests
         Globals.ParamSchemeList.GetScheme(own).Save()
         Assert.Equal({"Again"}, XDocument.Load(file).Root.Elements().Select(Function(e) e.@Label))
     End Sub
+
+    <Fact>
+    Public Sub LoadsVariablesThatReferToEachOther()
+        Dim options = SaveSchemes({Calc("Loop1", "DefinePointHalf", Arg("Loop2", "Calculated"), Arg("B")),
+                                   Calc("Loop2", "DefinePointHalf", Arg("Loop1", "Calculated"), Arg("B")), JobVariables(1)}, "", "")
+        Dim calculator = NewCalculator()
+        calculator.ExportTrial(Trial())
+        calculator.ProcessLastTrial(options, False)
+        ' Loop2's reference back to Loop1 would close a cycle: it is kept unresolved and logged.
+        Assert.True(calculator.OutputErrorsToLog())
+        Assert.Equal("<?: Loop1>", CType(Globals.GetVariable("Loop2", ""), Calculated).GetArgumentVariable(0).Label)
+        Assert.Equal(Math.Sqrt(120 ^ 2 + 100 ^ 2), Globals.GetVariable("Dist", "").GetValue(13).GetValue("mm"), 6)
+    End Sub
 End Class

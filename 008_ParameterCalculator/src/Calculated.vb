@@ -701,13 +701,17 @@ Friend Class Calculated
                     If Not String.IsNullOrEmpty(typeName) Then
                         For Each var In varList
                             If var.Equals(referencedLabel) Then
-                                ' The referenced variable is resolved first if it is still
-                                ' unresolved, so its default value, and with it its projection
-                                ' type, is available below.
+                                ' A variable that already leads back to this one would close a
+                                ' cycle; it is left unresolved, as a missing one is.
+                                If var.DependsOn(Me) Then Exit For
+                                ' The slot is taken before the referenced variable is resolved,
+                                ' if it is still unresolved, so a reference back to this variable
+                                ' met there is seen as a cycle. Its default value, and with it its
+                                ' projection type, is then available below.
+                                MyArgList(i) = var
                                 If TypeOf (var) Is NoVariable OrElse Not var.GetDefaultValue.IsValid Then
                                     var.ResolveXML(varList)
                                 End If
-                                MyArgList(i) = var
                                 MyProjection(i) = EDefaultComponent.NA
                                 MyFactors(i) = GetDouble(XV.ElementAtOrDefault(i).@Factor, 1.0)
                                 ' Param and ReferenceVariable are written on every Variable
