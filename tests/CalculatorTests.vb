@@ -326,4 +326,16 @@ Public Class CalculatorRuleTests
         Assert.Equal("<?: Loop1>", CType(Globals.GetVariable("Loop2", ""), Calculated).GetArgumentVariable(0).Label)
         Assert.Equal(Math.Sqrt(120 ^ 2 + 100 ^ 2), Globals.GetVariable("Dist", "").GetValue(13).GetValue("mm"), 6)
     End Sub
+
+    <Fact>
+    Public Sub GivesAnUncachedValueAtAnEventBetweenFrames()
+        ' Then is Toward's distance from B, the offset, at the strike at 0.055 s (between frames 6 and 7). The
+        ' offset is changed after processing, as the input parameter dialog does; an uncached value follows it.
+        Dim options = SaveSchemes(JobVariables.Concat({Calc("Then", "DistBetween", Arg("Toward", "Calculated", "TimeOption=""Following"" Event=""Left Foot Strike"""), Arg("B"))}), "", "")
+        Dim calculator = NewCalculator()
+        calculator.ExportTrial(Trial(0.055F))
+        calculator.ProcessLastTrial(options, False)
+        CType(Globals.GetVariable("Offset", ""), InputParameter).Value.SetValue({80.0}, "mm")
+        Assert.Equal("79.9411 mm", calculator.GetVariableValue(6, Globals.GetVariable("Then", "")))
+    End Sub
 End Class

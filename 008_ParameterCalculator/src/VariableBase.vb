@@ -66,9 +66,9 @@ Friend MustInherit Class VariableBase
     Dim samp1 As Integer = Math.Floor(dSample)
     Dim samp2 As Integer = Math.Ceiling(dSample)
     If samp2 = samp1 Then Return GetValue(samp1, allowCache)
-    ' The neighbours are always read with caching allowed, whatever allowCache says.
-    Dim r1 As BaseType = GetValue(samp1, True)
-    Dim r2 As BaseType = GetValue(samp2, True)
+    ' The neighbours are read with the caller's allowCache.
+    Dim r1 As BaseType = GetValue(samp1, allowCache)
+    Dim r2 As BaseType = GetValue(samp2, allowCache)
     Return r1.Mult(samp2 - dSample) + r2.Mult(dSample - samp1)
   End Function
   Public Overrides Function GetDefaultValue() As BaseType
