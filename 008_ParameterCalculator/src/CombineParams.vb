@@ -203,7 +203,7 @@ Friend Class AverageParams
 	End Sub
 
 	Friend Overrides Function GetDefaultValue(ByRef p1 As ParamClass, ByRef p2 As ParamClass) As BaseType
-		Return p1.GetDefaultValue.Plus(p2.GetDefaultValue)
+		Return p1.GetDefaultValue.Plus(p2.GetDefaultValue).Divide(2.0)
 	End Function
 
 	Protected Overrides Function DoCalc(ByRef b1 As BaseType, ByRef b2 As BaseType) As BaseType
