@@ -94,31 +94,31 @@ Friend Class Trial
                 Dim subject As String = MyDP.GetSubjectName(iSubject)
                 Dim mpfilename As String = System.IO.Path.Combine(MyDP.PathFolder, subject.Trim & ".mp")
                 If File.Exists(mpfilename) Then
-                    Dim mpfile As StreamReader = File.OpenText(mpfilename)
+                    Using mpfile As StreamReader = File.OpenText(mpfilename)
 
-                    While Not mpfile.EndOfStream
-                        Dim line As String = mpfile.ReadLine
-                        If Not String.IsNullOrEmpty(line) Then
-                            Dim linesplit As String() = line.Split("="c)
-                            If linesplit.Length = 2 Then
-                                Dim label As String = linesplit(0).Trim
-                                Dim Value As Double
-                                ' Only lines of the form "$label=number" are used, parsed with
-                                ' invariant culture so a dot is always the decimal sign. Lines
-                                ' without exactly one "=" are ignored.
-                                If label(0) = "$"c AndAlso Double.TryParse(linesplit(1).Trim(), Globalization.NumberStyles.Any, Globalization.NumberFormatInfo.InvariantInfo, Value) = True Then
-                                    ' Example: "$Weight = 79.2" is stored as key "Weight" with
-                                    ' value 79.2.
-                                    label = label.Substring(1)
-                                    ' Only include if not containing %-sign and not already in list
-                                    If label(0) <> "%"c AndAlso Not MySubjectMeasurements.ContainsKey(label) Then
-                                        MySubjectMeasurements.Add(label, Value)
+                        While Not mpfile.EndOfStream
+                            Dim line As String = mpfile.ReadLine
+                            If Not String.IsNullOrEmpty(line) Then
+                                Dim linesplit As String() = line.Split("="c)
+                                If linesplit.Length = 2 Then
+                                    Dim label As String = linesplit(0).Trim
+                                    Dim Value As Double
+                                    ' Only lines of the form "$label=number" are used, parsed with
+                                    ' invariant culture so a dot is always the decimal sign. Lines
+                                    ' without exactly one "=" are ignored.
+                                    If label.StartsWith("$") AndAlso Double.TryParse(linesplit(1).Trim(), Globalization.NumberStyles.Any, Globalization.NumberFormatInfo.InvariantInfo, Value) = True Then
+                                        ' Example: "$Weight = 79.2" is stored as key "Weight" with
+                                        ' value 79.2.
+                                        label = label.Substring(1)
+                                        ' Only include if not containing %-sign and not already in list
+                                        If Not label.StartsWith("%") AndAlso Not MySubjectMeasurements.ContainsKey(label) Then
+                                            MySubjectMeasurements.Add(label, Value)
+                                        End If
                                     End If
                                 End If
                             End If
-                        End If
-                    End While
-                    mpfile.Close()
+                        End While
+                    End Using
                 End If
             Catch ex As Exception
                 MsgBox("Error reading subject measurements for subject: " & MyDP.GetSubjectName(iSubject) & vbNewLine & "Message: " & ex.Message)
@@ -228,6 +228,7 @@ Friend Class Trial
                 Globals.CurrentVariablesList.Add(param)
             Next
         Catch ex As Exception
+            Globals.Log.Add("Failed to read the XMP file """ & Me.XMPFilename & """: " & ex.Message, ELogLevel.ERROR_ExceptionThrown, False)
         End Try
     End Sub
     Public Sub RenameTrajectory(ByVal OldName As String, ByVal NewName As String)
@@ -334,7 +335,7 @@ Friend Class Trial
                                 End If
                             Next
 
-                            MyDP.SetTrajectory(outputPar.Label, outputPar.GetUnit.ToString(), outputPar.GetStartFrame(), x, y, z, res)
+                            MyDP.SetTrajectory(outputPar.Label, outputPar.GetUnit.ToString(), iC3DStartFrame, x, y, z, res)
                             Globals.Log.Add("Saving variable: """ & outputPar.Label & """", ELogLevel.Info, True, True)
                             MyStuffToSave = True
 
