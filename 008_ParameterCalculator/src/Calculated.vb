@@ -82,6 +82,7 @@ Friend Class Calculated
 
         Me.MyFunction = Other.MyFunction
         Me.MyNegateToken = Other.MyNegateToken
+        Me.MyWriteToC3D = Other.MyWriteToC3D
 
         Me.MyParamLabel = Other.MyParamLabel
         Me.MyParamUnit = Other.MyParamUnit
@@ -764,8 +765,9 @@ Friend Class Calculated
             If XERoot.Elements("SegmentProperties") IsNot Nothing Then
                 ParentVariable = XERoot.Elements("SegmentProperties").@Parent
                 If XERoot.Elements("SegmentProperties").@AttachedMarkers IsNot Nothing Then
-                    ' Splits on the same comma used by String.Join in SaveXML.
-                    AttachedMarkers = XERoot.Elements("SegmentProperties").@AttachedMarkers.Split(","c)
+                    ' Splits on the same comma used by String.Join in SaveXML; an empty list
+                    ' gives no markers.
+                    AttachedMarkers = XERoot.Elements("SegmentProperties").@AttachedMarkers.Split({","c}, StringSplitOptions.RemoveEmptyEntries)
                 End If
             End If
         Catch ex As Exception

@@ -393,9 +393,9 @@ Class CalculatedParam
                     End If
                 Case 2
                     If MyComponents(0).GetType Is GetType(EDefaultComponent) Then
-                        Return MyVariables(0).Label & " " & MyVariables(1).Label
+                        Return MyVariables(0).Label & " " & GetLabelString(1)
                     Else
-                        Return MyVariables(0).Label & "(" & MyComponents(0).ToString & ") " & MyVariables(1).Label & "(" & MyComponents(1).ToString & ")"
+                        Return MyVariables(0).Label & "(" & MyComponents(0).ToString & ") " & GetLabelString(1)
                     End If
                 Case Else
                     Return ""
