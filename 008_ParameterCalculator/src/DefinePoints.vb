@@ -117,12 +117,12 @@ End Class
 
 Friend Class DefinePointBetween
     Inherits BaseFunction
-    'Defines a point a certain percentage between two other points
+    'Defines a point a certain distance from one point towards another
     Public Sub New()
         MyBase.New()
     End Sub
     Protected Overrides Function DoCalculate(ByRef argList() As BaseType) As BaseType
-        'argList(0) is a percentage
+        'argList(0) is a distance
         'argList(1) is the start point
         'argList(2) is the end point
         Dim v As BaseType = argList(2).GetPoint - argList(1).GetPoint
@@ -192,12 +192,12 @@ Friend Class DefinePointPlaneLineIntersection
         ' the first entry of the solution is t.
         Dim m As System.Windows.Media.Media3D.Matrix3D = System.Windows.Media.Media3D.Matrix3D.Identity
         m.M11 = -V.X : m.M21 = -V.Y : m.M31 = -V.Z
-        ' The general columns (0,Nz,-Ny) and (-Nz,0,Nx) collapse to zero when N lies on the X or Y
-        ' axis, so those two cases use separate columns.
+        ' The general columns (0,Nz,-Ny) and (-Nz,0,Nx) both lie along Z when Nz is 0, so N on the
+        ' X axis, and any other N with Nz = 0, use separate columns.
         If N.Y = 0 AndAlso N.Z = 0 Then
             m.M22 = -N.X : m.M33 = N.X
-        ElseIf N.X = 0 AndAlso N.Z = 0 Then
-            m.M12 = N.Y : m.M22 = 0 : m.M33 = -N.Y
+        ElseIf N.Z = 0 Then
+            m.M12 = N.Y : m.M22 = -N.X : m.M33 = -N.Y
         Else
             m.M22 = N.Z : m.M32 = -N.Y : m.M13 = -N.Z : m.M33 = N.X
         End If

@@ -118,11 +118,11 @@ Public Class Line : Inherits BaseType
       Optional ByVal PlaneOrAxis As Object = Globals.ELineRotation.X) As BaseType
         Select Case CType(PlaneOrAxis, Globals.ELineProjection)
             Case Globals.ELineProjection.XY
-                Return New Line(New Point(MyPt.X, MyPt.Y, 0.0), New Point(MyDir.X, MyDir.Y, 0.0))
+                Return New Line(New Point(MyPt.X, MyPt.Y, 0.0), New Vector(MyDir.X, MyDir.Y, 0.0, MyDir.ReferencePoint))
             Case Globals.ELineProjection.XZ
-                Return New Line(New Point(MyPt.X, 0.0, MyPt.Z), New Point(MyDir.X, 0.0, MyDir.Z))
+                Return New Line(New Point(MyPt.X, 0.0, MyPt.Z), New Vector(MyDir.X, 0.0, MyDir.Z, MyDir.ReferencePoint))
             Case Globals.ELineProjection.YZ
-                Return New Line(New Point(0.0, MyPt.Y, MyPt.Z), New Point(0.0, MyDir.Y, MyDir.Z))
+                Return New Line(New Point(0.0, MyPt.Y, MyPt.Z), New Vector(0.0, MyDir.Y, MyDir.Z, MyDir.ReferencePoint))
         End Select
         ' Any other value returns this line itself, not a copy.
         Return Me

@@ -159,8 +159,8 @@ Class Rotation
     ''' </summary>
     Public Function GetAxisAngle() As Vector
         ' The trace equals 1 + 2cos(angle). The identity (trace 3) gives 0, and any quarter turn
-        ' (trace 1) gives pi/2.
-        Dim angle As Double = Math.Acos((MyRotationMatrix(0, 0) + MyRotationMatrix(1, 1) + MyRotationMatrix(2, 2) - 1) / 2)
+        ' (trace 1) gives pi/2. Rounding can push the cosine just past 1 or -1, so it is kept within.
+        Dim angle As Double = Math.Acos(Math.Max(-1.0, Math.Min(1.0, (MyRotationMatrix(0, 0) + MyRotationMatrix(1, 1) + MyRotationMatrix(2, 2) - 1) / 2)))
         ' The axis comes from the antisymmetric part of the matrix. That part vanishes at angle 0
         ' and also at a half turn, and both cases return the zero vector.
         Dim v1 As Double = MyRotationMatrix(2, 1) - MyRotationMatrix(1, 2)

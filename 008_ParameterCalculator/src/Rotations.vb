@@ -452,9 +452,39 @@ Friend Class DefineSegmentLSQ
                 Cov(i, j) /= 4.0
             Next
         Next
-        ' usage assumption is that the first column of Trans contains the eigen_vector (the coordinate axis of points)
-        Dim Xx As New Vector(Trans(0, 0), Trans(1, 0), Trans(2, 0), avg)
-        Dim Xy As New Vector(Trans(0, 1), Trans(1, 1), Trans(2, 1), avg)
+        ' Jacobi rotations turn Cov diagonal (ten sweeps are ample for 3 x 3). Trans gathers them,
+        ' so its columns become the eigenvectors, and s the eigenvalues, the spread along each.
+        For i As Integer = 0 To 2
+            Trans(i, i) = 1
+        Next
+        For sweep As Integer = 1 To 10
+            For p As Integer = 0 To 1
+                For q As Integer = p + 1 To 2
+                    If Cov(p, q) <> 0 Then
+                        Dim theta As Double = 0.5 * Math.Atan2(2 * Cov(p, q), Cov(q, q) - Cov(p, p))
+                        Dim c As Double = Math.Cos(theta), sn As Double = Math.Sin(theta)
+                        For k As Integer = 0 To 2
+                            Dim kp As Double = Cov(k, p), kq As Double = Cov(k, q)
+                            Cov(k, p) = c * kp - sn * kq : Cov(k, q) = sn * kp + c * kq
+                        Next
+                        For k As Integer = 0 To 2
+                            Dim pk As Double = Cov(p, k), qk As Double = Cov(q, k)
+                            Cov(p, k) = c * pk - sn * qk : Cov(q, k) = sn * pk + c * qk
+                            Dim tp As Double = Trans(k, p), tq As Double = Trans(k, q)
+                            Trans(k, p) = c * tp - sn * tq : Trans(k, q) = sn * tp + c * tq
+                        Next
+                    End If
+                Next
+            Next
+        Next
+        For i As Integer = 0 To 2
+            s(i) = Cov(i, i)
+        Next
+        ' The first axis is the eigenvector of the largest eigenvalue (the main direction of the
+        ' points), the second that of the next largest.
+        Dim order() As Integer = New Integer() {0, 1, 2}.OrderByDescending(Function(i) s(i)).ToArray()
+        Dim Xx As New Vector(Trans(0, order(0)), Trans(1, order(0)), Trans(2, order(0)), avg)
+        Dim Xy As New Vector(Trans(0, order(1)), Trans(1, order(1)), Trans(2, order(1)), avg)
         Dim AP As Vector = argList(1).Minus(argList(0)).GetVector  ' Align Principal Direction so as to 'safely' construct outward oriented axes
         ' Flips Xx when it points against the normal (B − A) × (C − A) of the first three
         ' markers.
@@ -477,13 +507,12 @@ Friend MustInherit Class DefineSegmentCluster
 
     ''' <summary>
     ''' Returns an XZ segment at avg, with the longest vector as first axis and the next longest
-    ''' as second. Comparisons are strict, so when the two largest are equal in length the last
-    ''' branch runs and v3 comes first.
+    ''' as second. When v1 is as long as the longest, it comes first.
     ''' </summary>
     Protected Function DefineSegment(ByVal avg As Point, ByVal v1 As Vector, ByVal v2 As Vector, ByVal v3 As Vector) As BaseType
         'The segment will be defined using the two largest vectors
         'Determine which of v1, v2 and v3 is the largest and which is the smallest
-        If (v1.Magnitude.MyDouble > v2.Magnitude.MyDouble) AndAlso (v1.Magnitude.MyDouble > v3.Magnitude.MyDouble) Then
+        If (v1.Magnitude.MyDouble >= v2.Magnitude.MyDouble) AndAlso (v1.Magnitude.MyDouble >= v3.Magnitude.MyDouble) Then
             'v1 is largest
             If v2.Magnitude.MyDouble > v3.Magnitude.MyDouble Then
                 'v1, v2
