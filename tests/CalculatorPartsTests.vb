@@ -36,4 +36,12 @@ Public Class CalculatorPartsTests
         Dim local = CType(fit.Mult(corner(100, 50)), Point)
         Assert.Equal({100.0, 0.0, 50.0}, {Math.Round(Math.Abs(local.X), 6), Math.Round(Math.Abs(local.Y), 6), Math.Round(Math.Abs(local.Z), 6)})
     End Sub
+
+    ' Labels
+
+    <Fact>
+    Public Sub MirrorsALabelThatIsOnlyTheSideLetter()
+        NewCalculator().ExportTrial(Trial())
+        Assert.Equal({"L", "R", "RKnee"}, {"L", "R", "LKnee"}.Select(AddressOf GetMirrorString))
+    End Sub
 End Class

@@ -433,8 +433,12 @@ Public Module Globals
       If String.IsNullOrEmpty(s) Then
          Return ""
       Else
-         Dim code() As String = New String() {"@@@AAA@@@", "@@@BBB@@@", "@@@CCC@@@", "@@@DDD@@@", "@@@EEE@@@", "@@@FFF@@@"}
-         Dim orgstring() As String = New String() {"", "", "", "", "", ""}
+         ' One slot for every variable label that s may contain, and one each for "Left" and "Right".
+         Dim code(CurrentVariablesList.Count + 1) As String
+         Dim orgstring(CurrentVariablesList.Count + 1) As String
+         For c As Integer = 0 To code.Length - 1
+            code(c) = "@@@" & c & "@@@"
+         Next
 
          Dim i As Integer = 0
 
@@ -452,7 +456,7 @@ Public Module Globals
                   If tempstring <> tB.Label Then
                      If GetVariable(tempstring, "").IsValid Then
                         ' The placeholder shields the already-mirrored part from the Left/Right
-                        ' passes below. Slot i pairs with orgstring(i), and there are six slots.
+                        ' passes below. Slot i pairs with orgstring(i).
                         s = s.Replace(tB.Label, code(i))
 
                         orgstring(i) = tempstring
@@ -480,11 +484,11 @@ Public Module Globals
          End If
 
          'swapping end's of the strings with the above code in mind
-         If (s(0) = LeftString(0)) AndAlso (Char.IsUpper(s(1)) Or Char.IsPunctuation(s(1))) Then
+         If (s(0) = LeftString(0)) AndAlso s.Length > 1 AndAlso (Char.IsUpper(s(1)) Or Char.IsPunctuation(s(1))) Then
             ' A leading "L" or "R" followed by an uppercase or punctuation character is treated as
             ' a side prefix, so "LKnee" becomes "RKnee".
             s = RightString(0) & s.Substring(1)
-         ElseIf (s(0) = RightString(0)) AndAlso (Char.IsUpper(s(1)) Or Char.IsPunctuation(s(1))) Then
+         ElseIf (s(0) = RightString(0)) AndAlso s.Length > 1 AndAlso (Char.IsUpper(s(1)) Or Char.IsPunctuation(s(1))) Then
             s = LeftString(0) & s.Substring(1)
          End If
 
