@@ -44,4 +44,26 @@ Public Class CalculatorPartsTests
         NewCalculator().ExportTrial(Trial())
         Assert.Equal({"L", "R", "RKnee"}, {"L", "R", "LKnee"}.Select(AddressOf GetMirrorString))
     End Sub
+
+    ' VSK and export
+
+    <Fact>
+    Public Sub ExportsToExcelAgainAfterAWorkbookCouldNotBeCreated()
+        Dim options = SaveSchemes({Calc("Dist", "DistBetween", Arg("A"), Arg("B"))}, "", Param("MaxDist", "MaximumValue", "Variable=""Dist"" Unit=""mm"""))
+        Dim engine = NewCalculator()
+        Dim file = Path.Combine(Folder, Guid.NewGuid().ToString("N") & ".xls")
+        Calculator.ExportType = Calculator.EExportType.Excel
+        Calculator.DoExportParameters = True
+        Try
+            engine.ExportTrial(Trial())
+            Calculator.ExportFilenameExcel = Path.Combine(Folder, "missing", "book.xls")
+            Assert.False(engine.ProcessLastTrial(options, False))
+            Calculator.ExportFilenameExcel = file
+            engine.ProcessLastTrial(options, False)
+        Finally
+            Calculator.DoExportParameters = False
+        End Try
+        Dim sheet As Microsoft.Office.Interop.Excel.Worksheet = New Microsoft.Office.Interop.Excel.Application().Workbooks.Open(file).Worksheets(1)
+        Assert.Equal("MaxDist", sheet.Cells(2, 4).Value)
+    End Sub
 End Class

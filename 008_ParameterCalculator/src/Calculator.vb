@@ -746,6 +746,9 @@ Public Class Calculator
                                             Catch ex3 As Exception
                                                 MyExcelApp.Workbooks.Item(1).Close(False)
                                                 Globals.Log.Add(ex3.Message, ELogLevel.ERROR_ExceptionThrown)
+                                                ' Excel is quit, so the next export starts it again.
+                                                MyExcelApp.Quit()
+                                                MyExcelApp = Nothing
                                                 Return False
                                             End Try
                                         End Try
@@ -875,6 +878,11 @@ Public Class Calculator
                             Catch ex As Exception
                                 ' Export errors only show a message box. The method still goes on
                                 ' to write the parameters to the data provider.
+                                ' The file is closed all the same; should flushing it fail too, ex already tells why.
+                                Try
+                                    MyCurrentOutputFile.Close()
+                                Catch
+                                End Try
                                 MessageBox.Show(ex.Message)
                             End Try
 

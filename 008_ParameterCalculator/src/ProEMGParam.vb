@@ -13,14 +13,15 @@ Friend Class ProEMGParam
             End If
             For Each xValue In From p In xparam.Elements("ParameterValue")
                 ' Invariant culture makes "1.5" parse the same under any Windows locale. A
-                ' malformed value throws, which skips the remaining values and the label.
+                ' malformed value throws, which skips the remaining values and the label, and is
+                ' logged.
                 Dim tmpnum As BaseType = New Number(Double.Parse(xValue.@Value, NumberFormatInfo.InvariantInfo), OutputUnit)
                 AddValueWithoutTiming(tmpnum)
             Next
             MyLabel = Utils.GetString(xparam.Parent.@Name, "") & Utils.GetString(xparam.@Name, "")
 
         Catch ex As Exception
-            ' do nothing
+            Globals.Log.Add("Reading ProEMG parameter """ & Utils.GetString(xparam.@Name, "") & """ failed. Message: " & ex.Message, ELogLevel.ERROR_ExceptionThrown)
         End Try
     End Sub
     Public Overrides Function GetDefaultValue() As BaseType
