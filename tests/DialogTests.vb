@@ -186,6 +186,25 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub ADialogGivenNoSchemeOpensOnTheDefaultSchemeWhereverItIsListed()
+        Dim def = GlobalUtilities.Utils.DefaultName
+        Using d = Open(New ConstantDialog, Name)
+            ' The default scheme, deleted and made anew, comes last in the list.
+            Dim sw = d.SW, box = CType(sw.Controls.Find("DropDown", True)(0), ComboBox)
+            sw.SelectedItem = def
+            Answer("OK", Sub() Btn(sw, "DeleteBtn").PerformClick())
+            Btn(sw, "NewBtn").PerformClick()
+            box.Text = def
+            sw.HandleKeyDownPress(New KeyEventArgs(Keys.Enter))
+            Assert.Equal(def, Texts(box).Last)
+            Using f As New Form, other As New ConstantDialog
+                f.Controls.Add(other) : f.Show() : Application.DoEvents()
+                Assert.Equal(def, other.CurrentScheme)
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AddsCopiesMirrorsRemovesAndUndoesItems()
         Using d = Open(New VariableDialog, Name)
             d.SW.EnterEditMode()

@@ -273,7 +273,7 @@ Public Class DialogBaseClass
     Protected Sub MyBaseLoad(ByRef list As List(Of BaseClassAllVariables), ByRef SchemeList As GlobalUtilities.Schemes.SchemeList, ByRef DefaultScheme As GlobalUtilities.Schemes.EditableItemBaseClass)
         MyList = list
         SW.Initialize(SchemeList, DefaultScheme, "")
-        If Not (InitiallySelectedScheme Is Nothing) Then
+        If Not String.IsNullOrEmpty(InitiallySelectedScheme) Then
             'If there is a passed scheme name, then use that
             SW.SelectedItem = InitiallySelectedScheme
         Else
