@@ -426,6 +426,35 @@ Public Class DialogTests
     End Sub
 
     <Fact>
+    Public Sub GroupEditorRenamesComponentsAndKeepsEachVariablesCheckOnAnotherScheme()
+        Dim group = Function(v As String) $"<{v} LeftIdentifier=""L"" RightIdentifier=""R""><Components><{v}X Selected=""True""/></Components><Functions/><Output/></{v}>"
+        SaveScheme("Param", Name & "g", "<ParamScheme>" & group("KNE") & group("ANK") & "</ParamScheme>")
+        SaveScheme("Param", Name & "h", "<ParamScheme>" & group("ANK") & "</ParamScheme>")
+        Dim checked As String() = Nothing
+        Using d = Open(New ParameterDialog, Name & "g", Name)
+            OnModal("GroupParameterDefiner", Sub() d.EditGroupBtn.PerformClick(),
+                    Sub(f)
+                        Dim g = CType(f, GroupParameterDefiner)
+                        Choose(g.VariableFilterCombo, "Point")
+                        g.VariableListBox.SelectedIndex = g.VariableListBox.FindStringExact("ANK(L/R)")
+                        ' The name box is cleared to type a new name.
+                        g.SW.EnterEditMode()
+                        g.ComponentsListBox.SelectedIndex = 0
+                        g.ComponentNameTB.Text = ""
+                        g.ComponentNameTB.Text = "Fwd"
+                        Btn(g.SW, "SaveBtn").PerformClick()
+                        ' Loading a scheme without KNE while ANK is selected.
+                        g.SW.SelectedItem = Name & "h"
+                        checked = g.VariableListBox.CheckedItems.Cast(Of Object).Select(Function(x) x.ToString).ToArray()
+                        g.Cancel_Button.PerformClick()
+                    End Sub)
+        End Using
+        Assert.Equal({"ANK(L/R)"}, checked)
+        Dim saved = XDocument.Load(Path.Combine(Folder, "ParamSchemes", Name & "g.ParamScheme")).Root
+        Assert.Equal({"KNEX", "Fwd"}, saved.Elements.Select(Function(e) e.<Components>.Elements.Single.Name.LocalName))
+    End Sub
+
+    <Fact>
     Public Sub ExportButtonFillsAWorkbook()
         Using d = Open(New ConstantDialog, Name)
             d.ExportBtn.PerformClick()

@@ -354,7 +354,8 @@ Friend Class GroupParameterDefiner
     End Function
 
     Private Sub VariableListBox_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles VariableListBox.ItemCheck
-        Dim xCur As XElement = GetSelectedVariableXE()
+        ' The row being checked, which need not be the selected one: UpdateSelectedVariables sets every row.
+        Dim xCur As XElement = MyXML.Elements().FirstOrDefault(Function(x) x.Name.LocalName = CType(VariableListBox.Items(e.Index), VariableBase).Label)
         If xCur IsNot Nothing Then
             ' ItemCheck fires before the check state changes, so the new state comes from
             ' e.NewValue. CStr gives "True" or "False".
@@ -454,9 +455,9 @@ Friend Class GroupParameterDefiner
     End Sub
 
     Private Sub ComponentNameTB_TextChanged(sender As Object, e As EventArgs) Handles ComponentNameTB.TextChanged
-        If ComponentsListBox.SelectedItem IsNot Nothing Then
+        If ComponentsListBox.SelectedItem IsNot Nothing AndAlso Xml.XmlReader.IsName(ComponentNameTB.Text) Then
             ' Renaming the element renames the component in the scheme XML. An empty or otherwise
-            ' invalid XML name makes the Name setter throw.
+            ' invalid XML name, as while a name is retyped, leaves the last valid name.
             CType(ComponentsListBox.SelectedItem, XElement).Name = ComponentNameTB.Text
         End If
     End Sub
@@ -540,7 +541,7 @@ Friend Class GroupParameterDefiner
                 ' Every stored function with the same description is removed.
                 Dim funcX = xCur.Elements("Functions").Elements().Where(Function(p) p.Value = xFunc.Value).Select(Function(p) p)
                 If funcX.Count > 0 Then
-                    For Each x As XElement In funcX
+                    For Each x As XElement In funcX.ToList()
                         x.Remove()
                     Next
                 End If
