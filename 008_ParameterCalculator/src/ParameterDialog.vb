@@ -530,10 +530,11 @@ Public Class ParameterDialog
 
     '' Edit the groups
     Private Sub EditGroupBtn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles EditGroupBtn.Click
-        Dim d As New GroupParameterDefiner
-        d.InitiallySelectedScheme = SW.SelectedItem
-        ' The dialog is modal, so the parameter dialog waits until the group editor closes.
-        d.ShowDialog()
+        Using d As New GroupParameterDefiner
+            d.InitiallySelectedScheme = SW.SelectedItem
+            ' The dialog is modal, so the parameter dialog waits until the group editor closes.
+            d.ShowDialog()
+        End Using
     End Sub
 
     Private Sub XMPExportCB_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles XMPExportCB.CheckedChanged

@@ -199,7 +199,7 @@ Public Class VariableDialog
             End If
             UpdateNegateCombo(var)
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message)
         End Try
 
     End Sub
