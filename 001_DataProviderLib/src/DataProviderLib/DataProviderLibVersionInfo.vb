@@ -24,8 +24,8 @@ Public Module DataProviderLibVersionInfo
 	Friend Const DATAPROVIDERLIB_FULL_VERSION_STRING As String = "1.3.0.116647h"
 	Friend Const DATAPROVIDERLIB_VERSION_STRING As String = "1.3"
 	Friend Const DATAPROVIDERLIB_COMPANY As String = "Valnebex Motion Systems Ltd"
-	Friend Const DATAPROVIDERLIB_COPYRIGHT As String = "Copyright " & ChrW(&HA9) & " 2019 Valnebex Motion Systems Ltd. All rights reserved."
-	Friend Const DATAPROVIDERLIB_TRADEMARK As String = "Valnebex" & ChrW(&HAE) & " is a registered trademark of ZENRILIA Plc."
+	Friend Const DATAPROVIDERLIB_COPYRIGHT As String = "Copyright © 2019 Valnebex Motion Systems Ltd. All rights reserved."
+	Friend Const DATAPROVIDERLIB_TRADEMARK As String = "Valnebex® is a registered trademark of ZENRILIA Plc."
 	Friend Const DATAPROVIDERLIB_PROJECT_NAME As String = "DataProviderLib"
 	''' <summary>
 	''' The fourth field is left at 0 here, while the file version below carries the numeric

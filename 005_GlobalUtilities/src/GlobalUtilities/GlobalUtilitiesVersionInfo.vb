@@ -31,8 +31,8 @@ Public Module GlobalUtilitiesVersionInfo
     Friend Const GLOBALUTILITIES_FULL_VERSION_STRING As String = "1.3.0.116647h"
     Friend Const GLOBALUTILITIES_VERSION_STRING As String = "1.3"
     Friend Const GLOBALUTILITIES_COMPANY As String = "Example Systems Ltd"
-    Friend Const GLOBALUTILITIES_COPYRIGHT As String = "Copyright \x00A9 2019 Example Systems Ltd. All rights reserved."
-    Friend Const GLOBALUTILITIES_TRADEMARK As String = "Example\x00AE is a registered trademark of Example Holdings Plc."
+    Friend Const GLOBALUTILITIES_COPYRIGHT As String = "Copyright © 2019 Example Systems Ltd. All rights reserved."
+    Friend Const GLOBALUTILITIES_TRADEMARK As String = "Example® is a registered trademark of Example Holdings Plc."
     Friend Const GLOBALUTILITIES_PROJECT_NAME As String = "GlobalUtilities"
     ''' <summary>
     ''' Keeps the revision part at 0, while the file version carries 116647.
