@@ -437,10 +437,11 @@ Public Class DialogTests
                         Dim g = CType(f, GroupParameterDefiner)
                         Choose(g.VariableFilterCombo, "Point")
                         g.VariableListBox.SelectedIndex = g.VariableListBox.FindStringExact("ANK(L/R)")
-                        ' The name box is cleared to type a new name.
+                        ' The name box is cleared to type a new name, and a colon typed on the way.
                         g.SW.EnterEditMode()
                         g.ComponentsListBox.SelectedIndex = 0
                         g.ComponentNameTB.Text = ""
+                        g.ComponentNameTB.Text = "F:"
                         g.ComponentNameTB.Text = "Fwd"
                         Btn(g.SW, "SaveBtn").PerformClick()
                         ' Loading a scheme without KNE while ANK is selected.

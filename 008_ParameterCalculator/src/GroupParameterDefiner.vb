@@ -455,9 +455,10 @@ Friend Class GroupParameterDefiner
     End Sub
 
     Private Sub ComponentNameTB_TextChanged(sender As Object, e As EventArgs) Handles ComponentNameTB.TextChanged
-        If ComponentsListBox.SelectedItem IsNot Nothing AndAlso Xml.XmlReader.IsName(ComponentNameTB.Text) Then
+        If ComponentsListBox.SelectedItem IsNot Nothing AndAlso Xml.XmlReader.IsName(ComponentNameTB.Text) AndAlso Not ComponentNameTB.Text.Contains(":") Then
             ' Renaming the element renames the component in the scheme XML. An empty or otherwise
-            ' invalid XML name, as while a name is retyped, leaves the last valid name.
+            ' invalid XML name, or one with a colon, as while a name is retyped, leaves the last
+            ' valid name.
             CType(ComponentsListBox.SelectedItem, XElement).Name = ComponentNameTB.Text
         End If
     End Sub
