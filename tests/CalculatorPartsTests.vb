@@ -4,10 +4,6 @@ Imports ParameterCalculator
 ''' <summary>The Calculator's parts on the trial of CalcFixture: points, lines and rotations, labels, and the export.</summary>
 <Collection("Calculator")>
 Public Class CalculatorPartsTests
-    Private Shared Function At(label As String, frame As Integer) As String
-        Return Globals.GetVariable(label, "").GetValue(frame).GetValueString(False)
-    End Function
-
     ' Points, lines and rotations
 
     <Fact>

@@ -10,6 +10,11 @@ Imports ParameterCalculator
 Friend Module CalcFixture
     Friend ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "calc" & Guid.NewGuid().ToString("N"))
 
+    ''' <summary>A calculated variable's value at a frame, as it is written out.</summary>
+    Friend Function At(label As String, frame As Integer) As String
+        Return Globals.GetVariable(label, "").GetValue(frame).GetValueString(False)
+    End Function
+
     ''' <summary>A float C3D file at 100 Hz, frames 1..n, subject S, markers given as name and point per time.</summary>
     Friend Function WriteTrial(file As String, n As Integer, ParamArray markers As Tuple(Of String, Func(Of Double, Double()))()) As DataProvider
         Dim prm As New List(Of Byte) From {1, 80, 1, 84}
@@ -241,10 +246,6 @@ Public Class CalculatorRuleTests
         calculator.ExportTrial(Trial(0.05F, 0.1F, 0.15F))
         calculator.ProcessLastTrial(options, False)
     End Sub
-
-    Private Shared Function At(label As String, frame As Integer) As String
-        Return Globals.GetVariable(label, "").GetValue(frame).GetValueString(False)
-    End Function
 
     Private Shared Function Values(label As String) As Double()
         Dim p = CType(Globals.ParamList.First(Function(x) x.Label = label), ParamClass)
