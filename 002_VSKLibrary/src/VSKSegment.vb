@@ -61,7 +61,7 @@ Public Class VSKSegment
             End If
 
 
-            Dim children = xe.Elements().Where(Function(p) p.Name.LocalName.StartsWith("Joint")).Select(Function(p) p)
+            Dim children = xe.Elements().Where(Function(p) p.Name.LocalName.StartsWith("Joint"))
             'This section deals with the weird unknown part of child joint type and position methods
             If children.Count = 1 Then
                 Try
