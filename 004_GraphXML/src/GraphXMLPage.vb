@@ -33,18 +33,18 @@ Public Class GraphXMLPage
 
     Public Function GetName(index As Integer) As String
         Dim s As XElement = MyXML.Elements("Graph")(index)
-        Return CStr(s.@Name)
+        Return s.@Name
     End Function
 
     ''' <summary>
     ''' A page without a Title attribute gives Nothing.
     ''' </summary>
     Public Function GetTitle() As String
-        Return CStr(MyXML.@Title)
+        Return MyXML.@Title
     End Function
 
     Public Sub SetTitle(title As String)
-        MyXML.@Title = CStr(title)
+        MyXML.@Title = title
     End Sub
 
     Public Sub AddItem(ByRef qvi As QuickViewItem)
