@@ -1,4 +1,4 @@
-Imports C3D
+Imports C3DLibrary
 
 Public Class DataProviderNexus
     Inherits DataProviderLib.DataProvider
