@@ -394,7 +394,7 @@ Friend Class DataProviderC3D
             Dim chix = MyC3D.GetForceplate(index).AnalogChannelIndices
             ' Video frame 1 maps to analog sample 0; with AnalogToVideoRatio 10, frame 5 reads
             ' analog sample 40.
-            Dim aFrame = CInt((frame - 1) * MyC3D.AnalogToVideoRatio)
+            Dim aFrame = (frame - 1) * MyC3D.AnalogToVideoRatio
             ' Plate channel indices are one-based, hence the -1. The six values come from the
             ' plate's first six channels in that order.
             Return {MyC3D.GetAnalogChannel(chix(0) - 1).GetDataAt(aFrame).ToDouble,
