@@ -60,7 +60,7 @@ Public Module DataProviderFunctions
                                                                    New NexusEventName("", ""), _
                                                                    New NexusEventName("", ""), _
                                                                    New NexusEventName("", "")}.Concat(
-                                              Enumerable.Repeat(New NexusEventName("General", ""), EventNames.Length - 15)).ToArray()
+                                              Enumerable.Repeat(New NexusEventName("General", ""), EventNames.Length - EEventTypes.Custom)).ToArray()
 
     ''' <summary>
     ''' Valid is False, so BoundingBox.Expand ignores this point instead of pulling the box towards
