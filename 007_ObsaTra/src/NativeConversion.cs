@@ -23,7 +23,7 @@ internal static class NativeConversion {
         }
     }
 
-    internal static unsafe string ToManagedString(std.ah* i_rString) {
+    internal static unsafe string ToManagedString(std.basic_string* i_rString) {
         sbyte* text = (sbyte*)i_rString;
         // The uint at byte offset 20 decides where the characters live; below 16 they sit inline
         // at the start of the object.

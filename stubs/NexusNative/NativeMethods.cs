@@ -29,13 +29,13 @@ public static unsafe class NativeMethods
         return c == null ? null : c.Session;
     }
 
-    private static std.ah* Strings(IntPtr handle, IList<string> texts)
+    private static std.basic_string* Strings(IntPtr handle, IList<string> texts)
     {
         Client c = (Client)GCHandle.FromIntPtr(handle).Target;
-        IntPtr block = Marshal.AllocHGlobal(sizeof(std.ah) * Math.Max(1, texts.Count));
+        IntPtr block = Marshal.AllocHGlobal(sizeof(std.basic_string) * Math.Max(1, texts.Count));
         c.Owned.Add(block);
-        std.ah* items = (std.ah*)block;
-        for (int i = 0; i < texts.Count; i++) std.ah.Write(items + i, texts[i], c.Owned);
+        std.basic_string* items = (std.basic_string*)block;
+        for (int i = 0; i < texts.Count; i++) std.basic_string.Write(items + i, texts[i], c.Owned);
         return items;
     }
 
@@ -82,7 +82,7 @@ public static unsafe class NativeMethods
     }
 
     /// <summary>The commands are the requests this library answers.</summary>
-    public static R GetCommandList(IntPtr handle, out std.ah* names, out int count)
+    public static R GetCommandList(IntPtr handle, out std.basic_string* names, out int count)
     {
         string[] list = Connected(handle) == null ? new string[0] : typeof(NativeMethods).GetMethods()
             .Where(m => m.IsStatic && m.ReturnType == typeof(R)).Select(m => m.Name).ToArray();
@@ -104,10 +104,10 @@ public static unsafe class NativeMethods
         return GetTrialRange(handle, out start, out end);
     }
 
-    public static R GetTrialName(IntPtr handle, out std.ah* path, out std.ah* name)
+    public static R GetTrialName(IntPtr handle, out std.basic_string* path, out std.basic_string* name)
     {
         Session s = Connected(handle);
-        std.ah* texts = Strings(handle, s == null ? new[] { "", "" } : new[] { s.Folder, s.Name });
+        std.basic_string* texts = Strings(handle, s == null ? new[] { "", "" } : new[] { s.Folder, s.Name });
         path = texts;
         name = texts + 1;
         return s == null ? R.NotConnected : R.Success;
@@ -126,12 +126,12 @@ public static unsafe class NativeMethods
         return s == null ? R.NotConnected : item == null ? R.ApplicationError : R.Success;
     }
 
-    public static R GetDeviceDetails(IntPtr handle, uint deviceID, out std.ah* name, out std.ah* type, out double rate, out uint[] outputIDs)
+    public static R GetDeviceDetails(IntPtr handle, uint deviceID, out std.basic_string* name, out std.basic_string* type, out double rate, out uint[] outputIDs)
     {
         Session s = Connected(handle);
         Session.Device d;
         R result = Find(s, s == null ? null : s.Devices, deviceID, out d);
-        std.ah* texts = Strings(handle, d == null ? new[] { "", "" } : new[] { d.Name, d.Type });
+        std.basic_string* texts = Strings(handle, d == null ? new[] { "", "" } : new[] { d.Name, d.Type });
         name = texts;
         type = texts + 1;
         rate = d == null ? 0 : d.Rate;
@@ -139,15 +139,15 @@ public static unsafe class NativeMethods
         return result;
     }
 
-    public static R GetDeviceOutputDetails(IntPtr handle, uint deviceID, uint outputID, out std.ah* name, out std.ah* type,
-        out std.ah* unit, out bool ready, out uint[] channelIDs, out std.ah* channelNames)
+    public static R GetDeviceOutputDetails(IntPtr handle, uint deviceID, uint outputID, out std.basic_string* name, out std.basic_string* type,
+        out std.basic_string* unit, out bool ready, out uint[] channelIDs, out std.basic_string* channelNames)
     {
         Session s = Connected(handle);
         Session.Device d;
         Session.DeviceOutput o = null;
         R result = Find(s, s == null ? null : s.Devices, deviceID, out d);
         if (d != null) result = Find(s, d.Outputs, outputID, out o);
-        std.ah* texts = Strings(handle, o == null ? new[] { "", "", "" } : new[] { o.Name, o.Type, o.Unit });
+        std.basic_string* texts = Strings(handle, o == null ? new[] { "", "", "" } : new[] { o.Name, o.Type, o.Unit });
         name = texts;
         type = texts + 1;
         unit = texts + 2;
@@ -171,7 +171,7 @@ public static unsafe class NativeMethods
         return result == R.Success && !known ? R.ApplicationError : result;
     }
 
-    public static R GetSubjectNames(IntPtr handle, out std.ah* names, out std.ah* models, out bool[] active, out int count)
+    public static R GetSubjectNames(IntPtr handle, out std.basic_string* names, out std.basic_string* models, out bool[] active, out int count)
     {
         Session s = Connected(handle);
         string[] subjects = s == null || s.Subject == null ? new string[0] : new[] { s.Subject };
@@ -200,7 +200,7 @@ public static unsafe class NativeMethods
         return s.AddEvent(subject, context, eventName, (frame - 1) / s.FrameRate + offset) ? R.Success : R.ApplicationError;
     }
 
-    private static R Names(IntPtr handle, Func<Session, string[]> list, out std.ah* names, out int count)
+    private static R Names(IntPtr handle, Func<Session, string[]> list, out std.basic_string* names, out int count)
     {
         Session s = Connected(handle);
         string[] found = s == null ? new string[0] : list(s);
@@ -209,7 +209,7 @@ public static unsafe class NativeMethods
         return s == null ? R.NotConnected : R.Success;
     }
 
-    public static R GetMarkerNames(IntPtr handle, string subject, out std.ah* names, out int count)
+    public static R GetMarkerNames(IntPtr handle, string subject, out std.basic_string* names, out int count)
     {
         return Names(handle, s => s.MarkerNames(subject, false), out names, out count);
     }
@@ -233,12 +233,12 @@ public static unsafe class NativeMethods
         return s == null ? R.NotConnected : found ? R.Success : R.ApplicationError;
     }
 
-    public static R GetModelOutputNames(IntPtr handle, string subject, out std.ah* names, out int count)
+    public static R GetModelOutputNames(IntPtr handle, string subject, out std.basic_string* names, out int count)
     {
         return Names(handle, s => s.MarkerNames(subject, true), out names, out count);
     }
 
-    public static R GetModelOutputDetails(IntPtr handle, string subject, string name, out std.ah* group, out std.ah* components, out std.ah* quantities, out int count)
+    public static R GetModelOutputDetails(IntPtr handle, string subject, string name, out std.basic_string* group, out std.basic_string* components, out std.basic_string* quantities, out int count)
     {
         Session s = Connected(handle);
         string[] parts = s == null ? null : s.OutputDetails(subject, name);
@@ -271,12 +271,12 @@ public static unsafe class NativeMethods
         return s.WriteOutput(subject, name, data, exists) ? R.Success : R.ApplicationError;
     }
 
-    public static R GetAnalysisParamNames(IntPtr handle, string subject, out std.ah* names, out int count)
+    public static R GetAnalysisParamNames(IntPtr handle, string subject, out std.basic_string* names, out int count)
     {
         return Names(handle, s => s.ParamNames(subject), out names, out count);
     }
 
-    public static R GetAnalysisParamDetails(IntPtr handle, string subject, string name, out float value, out std.ah* unit, out bool hasValue)
+    public static R GetAnalysisParamDetails(IntPtr handle, string subject, string name, out float value, out std.basic_string* unit, out bool hasValue)
     {
         Session s = Connected(handle);
         string found = null;
@@ -288,7 +288,7 @@ public static unsafe class NativeMethods
 
     public static R GetAnalysisParam(IntPtr handle, string subject, string name, out float value, out bool hasValue)
     {
-        std.ah* unit;
+        std.basic_string* unit;
         return GetAnalysisParamDetails(handle, subject, name, out value, out unit, out hasValue);
     }
 

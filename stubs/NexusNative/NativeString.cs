@@ -1,4 +1,4 @@
-// Stand-in for the native client library's string type (std.ah, 24 bytes) and result codes.
+// Stand-in for the native client library's string type (std.basic_string, 24 bytes) and result codes.
 using System;
 using System.Runtime.InteropServices;
 using System.Text;
@@ -20,12 +20,12 @@ namespace std
     /// <summary>Characters inline (bytes 0-15) when shorter than 16, else a pointer at byte 0;
     /// the length is at byte 16 and the capacity at byte 20.</summary>
     [StructLayout(LayoutKind.Sequential, Size = 24)]
-    public unsafe struct ah
+    public unsafe struct basic_string
     {
         private fixed byte m_Bytes[24];
 
         /// <summary>Writes text into this string; long text goes to a block added to owned.</summary>
-        internal static void Write(ah* target, string text, System.Collections.Generic.List<IntPtr> owned)
+        internal static void Write(basic_string* target, string text, System.Collections.Generic.List<IntPtr> owned)
         {
             byte[] bytes = Encoding.Default.GetBytes(text ?? "");
             byte* b = (byte*)target;

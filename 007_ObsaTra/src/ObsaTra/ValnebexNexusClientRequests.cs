@@ -25,7 +25,7 @@ namespace ObsaTra
             return NativeMethods.Connect(m_pClient, host);
         }
 
-        private static string[] ToManagedStrings(std.ah* items, int count)
+        private static string[] ToManagedStrings(std.basic_string* items, int count)
         {
             string[] texts = new string[count];
             for (int i = 0; i < count; i++)
@@ -37,7 +37,7 @@ namespace ObsaTra
 
         private void RetrieveCommandList()
         {
-            std.ah* names;
+            std.basic_string* names;
             int count;
             NativeMethods.GetCommandList(m_pClient, out names, out count);
             m_CommandList = ToManagedStrings(names, count);
@@ -60,7 +60,7 @@ namespace ObsaTra
         public Output_GetTrialName GetTrialName()
         {
             Output_GetTrialName o = new Output_GetTrialName();
-            std.ah* path, name;
+            std.basic_string* path, name;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetTrialName(m_pClient, out path, out name));
             o.Path = NativeConversion.ToManagedString(path);
             o.Name = NativeConversion.ToManagedString(name);
@@ -77,7 +77,7 @@ namespace ObsaTra
         public Output_GetDeviceDetails GetDeviceDetails(uint deviceID)
         {
             Output_GetDeviceDetails o = new Output_GetDeviceDetails();
-            std.ah* name, type;
+            std.basic_string* name, type;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetDeviceDetails(m_pClient, deviceID, out name, out type, out o.Rate, out o.DeviceOutputIDs));
             o.Name = NativeConversion.ToManagedString(name);
             o.Type = NativeConversion.ToManagedString(type);
@@ -87,7 +87,7 @@ namespace ObsaTra
         public Output_GetDeviceOutputDetails GetDeviceOutputDetails(uint deviceID, uint deviceOutputID)
         {
             Output_GetDeviceOutputDetails o = new Output_GetDeviceOutputDetails();
-            std.ah* name, type, unit, channelNames;
+            std.basic_string* name, type, unit, channelNames;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetDeviceOutputDetails(m_pClient, deviceID, deviceOutputID,
                 out name, out type, out unit, out o.Ready, out o.ChannelIDs, out channelNames));
             o.Name = NativeConversion.ToManagedString(name);
@@ -107,7 +107,7 @@ namespace ObsaTra
         public Output_GetSubjectNames GetSubjectNames()
         {
             Output_GetSubjectNames o = new Output_GetSubjectNames();
-            std.ah* names, models;
+            std.basic_string* names, models;
             int count;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetSubjectNames(m_pClient, out names, out models, out o.Active, out count));
             o.Names = ToManagedStrings(names, count);
@@ -132,7 +132,7 @@ namespace ObsaTra
         public Output_GetMarkerNames GetMarkerNames(string subjectName)
         {
             Output_GetMarkerNames o = new Output_GetMarkerNames();
-            std.ah* names;
+            std.basic_string* names;
             int count;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetMarkerNames(m_pClient, subjectName, out names, out count));
             o.Names = ToManagedStrings(names, count);
@@ -149,7 +149,7 @@ namespace ObsaTra
         public Output_GetModelOutputNames GetModelOutputNames(string subjectName)
         {
             Output_GetModelOutputNames o = new Output_GetModelOutputNames();
-            std.ah* names;
+            std.basic_string* names;
             int count;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetModelOutputNames(m_pClient, subjectName, out names, out count));
             o.Names = ToManagedStrings(names, count);
@@ -159,7 +159,7 @@ namespace ObsaTra
         public Output_GetModelOutputDetails GetModelOutputDetails(string subjectName, string modelOutputName)
         {
             Output_GetModelOutputDetails o = new Output_GetModelOutputDetails();
-            std.ah* group, components, quantities;
+            std.basic_string* group, components, quantities;
             int count;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetModelOutputDetails(m_pClient, subjectName, modelOutputName,
                 out group, out components, out quantities, out count));
@@ -200,7 +200,7 @@ namespace ObsaTra
         public Output_GetAnalysisParamNames GetAnalysisParamNames(string subjectName)
         {
             Output_GetAnalysisParamNames o = new Output_GetAnalysisParamNames();
-            std.ah* names;
+            std.basic_string* names;
             int count;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetAnalysisParamNames(m_pClient, subjectName, out names, out count));
             o.Names = ToManagedStrings(names, count);
@@ -210,7 +210,7 @@ namespace ObsaTra
         public Output_GetAnalysisParamDetails GetAnalysisParamDetails(string subjectName, string paramName)
         {
             Output_GetAnalysisParamDetails o = new Output_GetAnalysisParamDetails();
-            std.ah* unit;
+            std.basic_string* unit;
             o.Result = NativeConversion.ToResultCode(NativeMethods.GetAnalysisParamDetails(m_pClient, subjectName, paramName, out o.Value, out unit, out o.HasValue));
             o.Unit = NativeConversion.ToManagedString(unit);
             return o;
