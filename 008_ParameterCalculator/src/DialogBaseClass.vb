@@ -357,7 +357,7 @@ Public Class DialogBaseClass
 
     Private Sub MirrorBtn_Click(ByVal sender As Object, ByVal e As EventArgs) Handles MirrorBtn.Click
         Dim s As BaseClassAllVariables = Me.GetSelectedObject
-        CType(s, BaseClassAllVariables).Mirror()
+        s.Mirror()
         ' Clearing and then resetting the selection forces SelectedIndexChanged, so the detail
         ' controls reload the mirrored values.
         MyListView.SelectedObject = Nothing
