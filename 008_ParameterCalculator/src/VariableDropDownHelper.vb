@@ -114,7 +114,7 @@ Friend Class VariableDropDownHelper
                 ' Only time options from index 5 onward enable the event list. The index follows
                 ' the declaration order of ETimeOptions, because the list is filled from
                 ' Enum.GetValues.
-                MyEventDropDown.Enabled = MyTimeOptionDropDown.SelectedIndex >= 5
+                MyEventDropDown.Enabled = MyTimeOptionDropDown.SelectedIndex >= ETimeOptions.Previous
             End If
         ElseIf sender Is MyEventDropDown Then
             If MyEventDropDown.SelectedItem IsNot Nothing Then
@@ -131,7 +131,7 @@ Friend Class VariableDropDownHelper
         ' The factor is editable only when the type multiplied by 1 still gives a valid type.
         MyFactorTextBox.Enabled = hasVar AndAlso MyTypeDropDown.SelectedItem IsNot Nothing AndAlso DirectCast(MyTypeDropDown.SelectedItem, BaseType).Mult(1).isValid
         MyTimeOptionDropDown.Enabled = hasVar AndAlso MyDropDown.SelectedItem IsNot Nothing AndAlso DirectCast(MyDropDown.SelectedItem, VariableBase).IsTimeBased
-        MyEventDropDown.Enabled = MyTimeOptionDropDown.Enabled AndAlso MyTimeOptionDropDown.SelectedIndex >= 5
+        MyEventDropDown.Enabled = MyTimeOptionDropDown.Enabled AndAlso MyTimeOptionDropDown.SelectedIndex >= ETimeOptions.Previous
         Return True
     End Function
 
