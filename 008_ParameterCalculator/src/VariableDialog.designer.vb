@@ -81,7 +81,7 @@ Partial Class VariableDialog
 		Me.VariableParamTypeDropDown = New System.Windows.Forms.ComboBox()
 		Me.ExportC3DCB = New System.Windows.Forms.CheckBox()
 		Me.ComboBox5 = New System.Windows.Forms.ComboBox()
-		Me.Zma = New System.Windows.Forms.ComboBox()
+		Me.ComboBox6 = New System.Windows.Forms.ComboBox()
 		Me.ComboBox3 = New System.Windows.Forms.ComboBox()
 		Me.ComboBox4 = New System.Windows.Forms.ComboBox()
 		Me.ComboBox1 = New System.Windows.Forms.ComboBox()
@@ -700,14 +700,14 @@ Partial Class VariableDialog
 		Me.ComboBox5.Size = New System.Drawing.Size(135, 21)
 		Me.ComboBox5.TabIndex = 153
 		'
-		'Zma
+		'ComboBox6
 		'
-		Me.Zma.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-		Me.Zma.FormattingEnabled = True
-		Me.Zma.Location = New System.Drawing.Point(59, 154)
-		Me.Zma.Name = "Zma"
-		Me.Zma.Size = New System.Drawing.Size(135, 21)
-		Me.Zma.TabIndex = 153
+		Me.ComboBox6.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+		Me.ComboBox6.FormattingEnabled = True
+		Me.ComboBox6.Location = New System.Drawing.Point(59, 154)
+		Me.ComboBox6.Name = "ComboBox6"
+		Me.ComboBox6.Size = New System.Drawing.Size(135, 21)
+		Me.ComboBox6.TabIndex = 153
 		'
 		'ComboBox3
 		'
@@ -835,7 +835,7 @@ Partial Class VariableDialog
 	Friend WithEvents V4FactorTB As System.Windows.Forms.TextBox
 	Friend WithEvents Label19 As System.Windows.Forms.Label
 	Friend WithEvents ComboBox5 As System.Windows.Forms.ComboBox
-    Friend WithEvents Zma As System.Windows.Forms.ComboBox
+    Friend WithEvents ComboBox6 As System.Windows.Forms.ComboBox
 	Friend WithEvents ComboBox3 As System.Windows.Forms.ComboBox
 	Friend WithEvents ComboBox4 As System.Windows.Forms.ComboBox
 	Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
