@@ -273,7 +273,7 @@ Public MustInherit Class Base3D
 			If unit Is BaseUnit.Length Then
 				' A Length result goes through Clone, so Me's type survives; a Point stays a
 				' Point.
-				Return CType(Me, Base3D).Clone(X / tmp_count, Y / tmp_count, Z / tmp_count)
+				Return Clone(X / tmp_count, Y / tmp_count, Z / tmp_count)
 			Else
 				' Any other resulting unit turns into a Vector that carries Me's ReferencePoint.
 				Return New Vector(X / tmp_count, Y / tmp_count, Z / tmp_count, unit, ReferencePoint)
@@ -297,11 +297,11 @@ Public MustInherit Class Base3D
 		' Base3D minus Base3D needs equal units and keeps Me's type through Clone.
 		If TypeOf (Other) Is Base3D AndAlso Other.GetUnit() = MyUnit Then
             Dim tveccontrol As Base3D = CType(Other, Base3D)
-            Return CType(Me, Base3D).Clone(X - tveccontrol.X, Y - tveccontrol.Y, Z - tveccontrol.Z)
+            Return Clone(X - tveccontrol.X, Y - tveccontrol.Y, Z - tveccontrol.Z)
         ElseIf TypeOf (Other) Is Base1D AndAlso Other.GetUnit() = MyUnit Then
             Dim tOtherVal As Double = CType(Other, Base1D).MyDouble
             ' A 1D value is taken from every component: (5, 6, 7) - 1 gives (4, 5, 6).
-            Return CType(Me, Base3D).Clone(X - tOtherVal, Y - tOtherVal, Z - tOtherVal)
+            Return Clone(X - tOtherVal, Y - tOtherVal, Z - tOtherVal)
         End If
         Return UnknownType.Unknown
     End Function
@@ -320,7 +320,7 @@ Public MustInherit Class Base3D
         'reverse order of multiplication for segments
         If TypeOf (Other) Is Segment Then
             ' Segment operands hand the work to Segment.Mult with Me as the argument.
-            Return Other.Mult(CType(Me, BaseType))
+            Return Other.Mult(Me)
             'do dot product for vectors and points
         ElseIf TypeOf (Other) Is Base3D Then
             Dim tveccontrol As Base3D = CType(Other, Base3D)
@@ -335,7 +335,7 @@ Public MustInherit Class Base3D
             If NewUnit <> BaseUnit.Length Then
                 Return New Vector(X * tOtherVal, Y * tOtherVal, Z * tOtherVal, NewUnit, ReferencePoint)
             Else
-                Return CType(Me, Base3D).Clone(X * tOtherVal, Y * tOtherVal, Z * tOtherVal)
+                Return Clone(X * tOtherVal, Y * tOtherVal, Z * tOtherVal)
             End If
         End If
         Return UnknownType.Unknown
@@ -415,11 +415,11 @@ Public MustInherit Class Base3D
             Dim tveccontrol As Base3D = CType(Other, Base3D)
             ' Both operands must share a unit. The result keeps Me's type; Point handles Point +
             ' Vector before reaching here.
-            Return CType(Me, Base3D).Clone(X + tveccontrol.X, Y + tveccontrol.Y, Z + tveccontrol.Z)
+            Return Clone(X + tveccontrol.X, Y + tveccontrol.Y, Z + tveccontrol.Z)
         ElseIf TypeOf (Other) Is Base1D AndAlso Other.GetUnit() = MyUnit Then
             Dim tOtherVal As Double = CType(Other, Base1D).MyDouble
             ' A 1D value is added to every component: (1, 2, 3) + 1 gives (2, 3, 4).
-            Return CType(Me, Base3D).Clone(X + tOtherVal, Y + tOtherVal, Z + tOtherVal)
+            Return Clone(X + tOtherVal, Y + tOtherVal, Z + tOtherVal)
         End If
         Return UnknownType.Unknown
     End Function
@@ -433,7 +433,7 @@ Public MustInherit Class Base3D
 	''' <remarks></remarks>
 	Public Overrides Function Plus(ByVal Other As Double) As BaseType
 		' Other is taken to be in Me's stored units, and no unit check is made.
-		Return CType(Me, Base3D).Clone(X + Other, Y + Other, Z + Other)
+		Return Clone(X + Other, Y + Other, Z + Other)
 	End Function
 
 	''' <summary>
@@ -443,7 +443,7 @@ Public MustInherit Class Base3D
 	''' <returns>me - Other, where the units are assumed to be the same</returns>
 	''' <remarks></remarks>
 	Public Overrides Function Minus(ByVal Other As Double) As BaseType
-		Return CType(Me, Base3D).Clone(X - Other, Y - Other, Z - Other)
+		Return Clone(X - Other, Y - Other, Z - Other)
 	End Function
 
 	''' <summary>
@@ -456,7 +456,7 @@ Public MustInherit Class Base3D
 
 		' Unlike Mult(BaseType), this never changes the unit or the type. AddToAverage relies on
 		' that.
-		Return CType(Me, Base3D).Clone(X * Other, Y * Other, Z * Other)
+		Return Clone(X * Other, Y * Other, Z * Other)
 	End Function
 
 	''' <summary>
@@ -467,7 +467,7 @@ Public MustInherit Class Base3D
 	''' <remarks></remarks>
 	Public Overrides Function Divide(ByVal Other As Double) As BaseType
 		' A zero divisor gives Infinity or NaN components.
-		Return CType(Me, Base3D).Clone(X / Other, Y / Other, Z / Other)
+		Return Clone(X / Other, Y / Other, Z / Other)
 	End Function
 
 #End Region
@@ -485,17 +485,17 @@ Public MustInherit Class Base3D
         ' components in a new object.
         Select Case CType(PlaneOrAxis, Globals.EVectorProjection)
             Case Globals.EVectorProjection.X
-                Return CType(Me, Base3D).Clone(X, 0, 0)
+                Return Clone(X, 0, 0)
             Case Globals.EVectorProjection.Y
-                Return CType(Me, Base3D).Clone(0, Y, 0)
+                Return Clone(0, Y, 0)
             Case Globals.EVectorProjection.Z
-                Return CType(Me, Base3D).Clone(0, 0, Z)
+                Return Clone(0, 0, Z)
             Case Globals.EVectorProjection.XY
-                Return CType(Me, Base3D).Clone(X, Y, 0)
+                Return Clone(X, Y, 0)
             Case Globals.EVectorProjection.XZ
-                Return CType(Me, Base3D).Clone(X, 0, Z)
+                Return Clone(X, 0, Z)
             Case Globals.EVectorProjection.YZ
-                Return CType(Me, Base3D).Clone(0, Y, Z)
+                Return Clone(0, Y, Z)
         End Select
         ' Unlisted values return Me itself, not a copy.
         Return Me
@@ -519,21 +519,21 @@ Public MustInherit Class Base3D
         ' copy.
         Select Case Token
             Case Globals.ENegateValues.PPP
-                Return CType(Me, Base3D).Clone(X, Y, Z)
+                Return Clone(X, Y, Z)
             Case Globals.ENegateValues.PPN
-                Return CType(Me, Base3D).Clone(X, Y, -Z)
+                Return Clone(X, Y, -Z)
             Case Globals.ENegateValues.PNP
-                Return CType(Me, Base3D).Clone(X, -Y, Z)
+                Return Clone(X, -Y, Z)
             Case Globals.ENegateValues.PNN
-                Return CType(Me, Base3D).Clone(X, -Y, -Z)
+                Return Clone(X, -Y, -Z)
             Case Globals.ENegateValues.NPP
-                Return CType(Me, Base3D).Clone(-X, Y, Z)
+                Return Clone(-X, Y, Z)
             Case Globals.ENegateValues.NPN
-                Return CType(Me, Base3D).Clone(-X, Y, -Z)
+                Return Clone(-X, Y, -Z)
             Case Globals.ENegateValues.NNP
-                Return CType(Me, Base3D).Clone(-X, -Y, Z)
+                Return Clone(-X, -Y, Z)
             Case Globals.ENegateValues.NNN
-                Return CType(Me, Base3D).Clone(-X, -Y, -Z)
+                Return Clone(-X, -Y, -Z)
         End Select
         ' An unlisted token returns Me itself.
         Return Me
@@ -653,7 +653,7 @@ Public Class Point
 	''' <param name="pt">vector to use</param>
 	''' <remarks></remarks>
     Public Sub New(ByVal pt As Point)
-        MyBase.New(CType(pt, Base3D))
+        MyBase.New(pt)
     End Sub
 
 	''' <summary>
@@ -688,7 +688,7 @@ Public Class Point
 		If TypeOf (Other) Is Point Then
 			Dim tpoint As Point = CType(Other, Point)
 			' Point - Point gives a Vector, and the subtracted point is passed to it.
-			Return New Vector(X - tpoint.X, Y - tpoint.Y, Z - tpoint.Z, CType(tpoint, BaseType))
+			Return New Vector(X - tpoint.X, Y - tpoint.Y, Z - tpoint.Z, tpoint)
 		End If
 		' Any other operand uses Base3D subtraction, which keeps the Point type through Clone.
 		Return MyBase.Minus(Other)

@@ -45,7 +45,7 @@ Public Class Line : Inherits BaseType
         MyPt = New Point(pt1)
         ' The direction is not normalised and has the length of pt2 - pt1. Equal points give a
         ' zero direction.
-        MyDir = New Vector(CType(CType(pt2, BaseType) - CType(pt1, BaseType), Vector))
+        MyDir = New Vector(CType(pt2 - pt1, Vector))
     End Sub
 
     ''' <summary>
@@ -108,7 +108,7 @@ Public Class Line : Inherits BaseType
             Dim pt As Point = CType(bt, Point)
             ' This gives the foot of the perpendicular from pt. For example, a line through
             ' the origin along (2,0,0) and pt = (3,4,0) give (3,0,0).
-            Return CType(MyPt, BaseType) + dir * ((CType(pt, BaseType) - CType(MyPt, BaseType)) * dir)
+            Return MyPt + dir * ((pt - MyPt) * dir)
         Else
             Return UnknownType.Unknown
         End If

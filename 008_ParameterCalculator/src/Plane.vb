@@ -46,7 +46,7 @@ Public Class Plane : Inherits BaseType
         Dim cp As New CrossProd
         ' The normal is (pt2 - pt1) x (pt3 - pt1), so swapping two points flips its sign.
         ' Collinear points give a zero vector, which becomes NaN after Normalize.
-        Dim cpInput As BaseType() = {CType(pt2, BaseType) - CType(pt1, BaseType), CType(pt3, BaseType) - CType(pt1, BaseType)}
+        Dim cpInput As BaseType() = {pt2 - pt1, pt3 - pt1}
         Me.MyDir = CType(cp.Calculate(cpInput, Nothing), Vector)
         ' The normal is kept at unit length, which ProjectOntoMe relies on to remove exactly
         ' the normal component.
@@ -97,11 +97,11 @@ Public Class Plane : Inherits BaseType
         If TypeOf bt Is Point Then
             ' This subtracts the signed distance along the normal. For example, the plane z =
             ' 0 with normal (0,0,1) takes point (1,2,5) to (1,2,0).
-            Return CType(CType(bt, Point), BaseType) - CType(MyDir, BaseType) * ((CType(CType(bt, Point), BaseType) - CType(MyPt, BaseType)) * CType(MyDir, BaseType))
+            Return bt - MyDir * ((bt - MyPt) * MyDir)
         ElseIf TypeOf bt Is Vector Then
             ' A vector has no position, so MyPt is ignored and only the normal component is
             ' removed.
-            Return CType(CType(bt, Vector), BaseType) - CType(MyDir, BaseType) * (CType(CType(bt, Vector), BaseType) * CType(MyDir, BaseType))
+            Return bt - MyDir * (bt * MyDir)
         Else
             Return UnknownType.Unknown
         End If

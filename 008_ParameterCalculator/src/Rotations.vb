@@ -39,9 +39,8 @@ Friend Class DefineVector
     Inherits BaseFunction
 
     Protected Overrides Function DoCalculate(ByRef argList() As BaseType) As BaseType
-        ' The result points from the first point to the second. The casts make the subtraction
-        ' resolve against the BaseType operator.
-        Return CType(argList(1).GetPoint, BaseType) - CType(argList(0).GetPoint, BaseType)
+        ' The result points from the first point to the second.
+        Return argList(1).GetPoint - argList(0).GetPoint
     End Function
 End Class
 
@@ -841,8 +840,8 @@ Friend Class DistBetween
         Dim p1 As Point = argList(0).GetPoint
         Dim p2 As Point = argList(1).GetPoint
         ' Both directions are written, p1 − p2 and then p2 − p1, before the base XML.
-        xe.Add((CType(p1, BaseType) - CType(p2, BaseType)).ToXML)
-        xe.Add((CType(p2, BaseType) - CType(p1, BaseType)).ToXML)
+        xe.Add((p1 - p2).ToXML)
+        xe.Add((p2 - p1).ToXML)
         MyBase.AddXML(argList, res, xe)
     End Sub
 

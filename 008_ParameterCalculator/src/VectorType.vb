@@ -200,7 +200,7 @@ Imports System.Math
             ' Project onto vector that points in the same direction.
             Dim v As New Vector(Me) : v.Normalize()
             ' For example, this = (2,0,0) and bt = (3,4,0) give (3,0,0).
-            Return New Vector(CType(CType(v, BaseType) * (CType(v, BaseType) * bt), Vector))
+            Return New Vector(CType(v * (v * bt), Vector))
         Else
             Return UnknownType.Unknown
         End If
