@@ -188,7 +188,7 @@ Public MustInherit Class Base1D
 		' Every 1D subtype writes a "Number" element, so the Unit attribute is what tells them
 		' apart.
 		xxml.Add(New XAttribute("Unit", MyUnit.ToString()))
-		Return New XElement(xxml)
+		Return xxml
 	End Function
 
 #End Region

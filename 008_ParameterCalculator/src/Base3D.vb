@@ -722,9 +722,8 @@ Public Class Point
 #Region "toxml"
 
 	Protected Overrides Function GetXMLRoot() As XElement
-		Dim xxml As New XElement("Point")
 		' ToXML adds attributes, so a fresh element is returned on every call.
-		Return New XElement(xxml)
+		Return New XElement("Point")
 	End Function
 
 #End Region

@@ -102,7 +102,7 @@ Imports MatrixLibrary
 #Region "XML"
 
     Protected Overrides Function GetXMLRoot() As XElement
-        Return New XElement(New XElement(XName.Get("EulerAngle", ""))) ' An empty tag.
+        Return New XElement(XName.Get("EulerAngle", "")) ' An empty tag.
     End Function
 
 #End Region 'XML

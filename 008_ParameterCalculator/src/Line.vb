@@ -69,10 +69,9 @@ Public Class Line : Inherits BaseType
         ' <Line></Line>
         root.Add("")
         ' Add the two components of the line.
-        Dim content As XElement = New XElement(root)
-        content.Add(MyPt.ToXML())
-        content.Add(MyDir.ToXML())
-        Return content
+        root.Add(MyPt.ToXML())
+        root.Add(MyDir.ToXML())
+        Return root
     End Function
 
 #End Region 'XML

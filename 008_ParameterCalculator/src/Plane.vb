@@ -70,10 +70,9 @@ Public Class Plane : Inherits BaseType
         ' <Plane></Plane>
         root.Add("")
         ' Add the two components of the plane.
-        Dim content As New XElement(root)
-        content.Add(MyPt.ToXML())
-        content.Add(MyDir.ToXML())
-        Return content
+        root.Add(MyPt.ToXML())
+        root.Add(MyDir.ToXML())
+        Return root
     End Function
 
 #End Region 'XML

@@ -1190,14 +1190,11 @@ Friend Class AngleBetween
         e.Add(New XAttribute("Value", res.GetValue(BaseUnit.Angle.UnitStrings(0)).ToString(Globalization.NumberFormatInfo.InvariantInfo)))
         e.Add("")
 
-        ' The XElement copy constructor makes ee a copy of e. Only ee, with its added
-        ' children, goes into xe.
-        Dim ee As New System.Xml.Linq.XElement(e)
-        ee.Add(argList(0).ToXML)
-        ee.Add(argList(1).ToXML)
+        e.Add(argList(0).ToXML)
+        e.Add(argList(1).ToXML)
         ' The cross product is the normal of the plane the two vectors span.
-        ee.Add(argList(0).GetVector.CrossProduct(argList(1)).ToXML)
-        xe.Add(ee)
+        e.Add(argList(0).GetVector.CrossProduct(argList(1)).ToXML)
+        xe.Add(e)
         MyBase.AddXML(argList, res, xe)
     End Sub
 End Class
@@ -1219,12 +1216,11 @@ Friend Class AngleBetweenAround
         e.Add(New XAttribute("Value", res.GetValue(BaseUnit.Angle.UnitStrings(0)).ToString(Globalization.NumberFormatInfo.InvariantInfo)))
         e.Add("")
 
-        Dim ee As New System.Xml.Linq.XElement(e)
-        ee.Add(argList(0).ToXML)
-        ee.Add(argList(1).ToXML)
+        e.Add(argList(0).ToXML)
+        e.Add(argList(1).ToXML)
         ' The third argument is the normal the angle is measured around.
-        ee.Add(argList(2).ToXML)
-        xe.Add(ee)
+        e.Add(argList(2).ToXML)
+        xe.Add(e)
         MyBase.AddXML(argList, res, xe)
     End Sub
 End Class
@@ -1259,10 +1255,9 @@ Friend Class EulerAngleFunction
             ' The enum name, such as XYZ.
             e.Add(New XAttribute("Order", MySequence.ToString))
 
-            Dim ee As New System.Xml.Linq.XElement(e)
-            ee.Add(argList(0).ToXML)
-            ee.Add(argList(1).ToXML)
-            xe.Add(ee)
+            e.Add(argList(0).ToXML)
+            e.Add(argList(1).ToXML)
+            xe.Add(e)
         End If
     End Sub
 End Class

@@ -85,10 +85,7 @@
     ''' <returns>an xml containing nothing</returns>
     ''' <remarks></remarks>
     Public Overrides Function ToXML() As XElement
-        Dim xxml As New XElement("Unknown")
-        ' The XElement copy constructor returns a separate empty "Unknown" element with no
-        ' attributes.
-        Return New XElement(xxml)
+        Return New XElement("Unknown")
     End Function
 
 #End Region

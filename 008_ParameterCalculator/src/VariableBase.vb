@@ -15,9 +15,8 @@ Friend MustInherit Class VariableBase
   ''' only the empty content added here.
   ''' </summary>
   Public Shared Function GetXMLVisual(ByRef v As VariableBase, VideoFrameNumber As Integer) As XElement
-    Dim xVisual As New XElement(XName.Get("Visual", ""))
-    xVisual.Add("")
-    Dim xe As New XElement(xVisual)
+    Dim xe As New XElement(XName.Get("Visual", ""))
+    xe.Add("")
     If v IsNot Nothing Then v.GetVisual(VideoFrameNumber, xe)
     Return xe
   End Function

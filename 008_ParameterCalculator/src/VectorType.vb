@@ -211,9 +211,7 @@ Imports System.Math
 #Region "XML"
 
     Protected Overrides Function GetXMLRoot() As XElement
-        ' Passing an XElement to the constructor copies it, so the result is a new, empty
-        ' Vector element.
-        Return New XElement(New XElement(XName.Get("Vector", ""))) ' An empty tag.
+        Return New XElement(XName.Get("Vector", "")) ' An empty tag.
     End Function
 
 #End Region 'XML
@@ -300,7 +298,7 @@ Public Class Moment : Inherits Base3D
 #Region "XML"
 
     Protected Overrides Function GetXMLRoot() As XElement
-        Return New XElement(New XElement(XName.Get("Moment", ""))) ' An empty tag.
+        Return New XElement(XName.Get("Moment", "")) ' An empty tag.
     End Function
 
 #End Region 'XML
@@ -388,7 +386,7 @@ Public Class Force : Inherits Base3D
 #Region "XML"
 
     Protected Overrides Function GetXMLRoot() As XElement
-        Return New XElement(New XElement(XName.Get("Force", ""))) ' An empty tag.
+        Return New XElement(XName.Get("Force", "")) ' An empty tag.
     End Function
 
 #End Region 'XML
@@ -472,7 +470,7 @@ Public Class Power : Inherits Base3D
 #Region "XML"
 
     Protected Overrides Function GetXMLRoot() As XElement
-        Return New XElement(New XElement(XName.Get("Power", ""))) ' An empty tag.
+        Return New XElement(XName.Get("Power", "")) ' An empty tag.
     End Function
 
 #End Region 'XML
