@@ -172,7 +172,6 @@ Class Rotation
             Dim x As Double = angle * v1 / vnorm
             Dim y As Double = angle * v2 / vnorm
             Dim z As Double = angle * v3 / vnorm
-            Dim length As Double = Math.Sqrt(x * x + y * y + z * z)
             Return New Vector(x, y, z, New Point(0, 0, 0))
         Else
             Return New Vector(0, 0, 0, New Point(0, 0, 0))

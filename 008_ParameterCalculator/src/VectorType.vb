@@ -95,8 +95,7 @@ Imports System.Math
     ''' For example, (3, 4, 0) gives a Length of 5.
     ''' </summary>
     Public Function Magnitude() As Length
-        Dim x2 As Double = Math.Sqrt(X * X + Y * Y + Z * Z)
-        Return New Length(x2)
+        Return New Length(Math.Sqrt(X * X + Y * Y + Z * Z))
     End Function
 
 #End Region 'Functions
