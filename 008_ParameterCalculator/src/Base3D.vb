@@ -268,15 +268,15 @@ Public MustInherit Class Base3D
 		If TypeOf (Other) Is Base1D Then
 			' No unit match is required. The divisor's unit is folded into the result by
 			' MyUnit.Div, and a zero divisor gives Infinity or NaN components.
-			Dim tmp_count As Double = CType(Other, Base1D).MyDouble
+			Dim divisor As Double = CType(Other, Base1D).MyDouble
 			Dim unit As BaseUnit = MyUnit.Div(Other.GetUnit())
 			If unit Is BaseUnit.Length Then
 				' A Length result goes through Clone, so Me's type survives; a Point stays a
 				' Point.
-				Return Clone(X / tmp_count, Y / tmp_count, Z / tmp_count)
+				Return Clone(X / divisor, Y / divisor, Z / divisor)
 			Else
 				' Any other resulting unit turns into a Vector that carries Me's ReferencePoint.
-				Return New Vector(X / tmp_count, Y / tmp_count, Z / tmp_count, unit, ReferencePoint)
+				Return New Vector(X / divisor, Y / divisor, Z / divisor, unit, ReferencePoint)
 			End If
 		End If
 		Return UnknownType.Unknown
@@ -296,8 +296,8 @@ Public MustInherit Class Base3D
 
 		' Base3D minus Base3D needs equal units and keeps Me's type through Clone.
 		If TypeOf (Other) Is Base3D AndAlso Other.GetUnit() = MyUnit Then
-            Dim tveccontrol As Base3D = CType(Other, Base3D)
-            Return Clone(X - tveccontrol.X, Y - tveccontrol.Y, Z - tveccontrol.Z)
+            Dim tvec As Base3D = CType(Other, Base3D)
+            Return Clone(X - tvec.X, Y - tvec.Y, Z - tvec.Z)
         ElseIf TypeOf (Other) Is Base1D AndAlso Other.GetUnit() = MyUnit Then
             Dim tOtherVal As Double = CType(Other, Base1D).MyDouble
             ' A 1D value is taken from every component: (5, 6, 7) - 1 gives (4, 5, 6).
@@ -323,10 +323,10 @@ Public MustInherit Class Base3D
             Return Other.Mult(Me)
             'do dot product for vectors and points
         ElseIf TypeOf (Other) Is Base3D Then
-            Dim tveccontrol As Base3D = CType(Other, Base3D)
+            Dim tvec As Base3D = CType(Other, Base3D)
             ' This is the dot product, with no unit match required: (1, 2, 3)·(4, 5, 6) = 32, in
             ' the product unit.
-            Return (MyUnit.Mult(Other.GetUnit())).Create1DType(X * tveccontrol.X + Y * tveccontrol.Y + Z * tveccontrol.Z)
+            Return (MyUnit.Mult(Other.GetUnit())).Create1DType(X * tvec.X + Y * tvec.Y + Z * tvec.Z)
         ElseIf TypeOf (Other) Is Base1D Then
             Dim tOtherVal As Double = CType(Other, Base1D).MyDouble
             Dim NewUnit As BaseUnit = MyUnit.Mult(Other.GetUnit())
@@ -412,10 +412,10 @@ Public MustInherit Class Base3D
 
         'points and vectors are built off the same base so she'll be right.
         If TypeOf (Other) Is Base3D AndAlso Other.GetUnit() = MyUnit Then
-            Dim tveccontrol As Base3D = CType(Other, Base3D)
+            Dim tvec As Base3D = CType(Other, Base3D)
             ' Both operands must share a unit. The result keeps Me's type; Point handles Point +
             ' Vector before reaching here.
-            Return Clone(X + tveccontrol.X, Y + tveccontrol.Y, Z + tveccontrol.Z)
+            Return Clone(X + tvec.X, Y + tvec.Y, Z + tvec.Z)
         ElseIf TypeOf (Other) Is Base1D AndAlso Other.GetUnit() = MyUnit Then
             Dim tOtherVal As Double = CType(Other, Base1D).MyDouble
             ' A 1D value is added to every component: (1, 2, 3) + 1 gives (2, 3, 4).
@@ -614,12 +614,12 @@ Public Class Point
             ' The running mean is (current * n + Other) / (n + 1). Averaging (2, 0, 0) then (4, 0,
             ' 0) gives (2*1 + 4)/2 = 3 in X. If Other's unit differs, Plus returns Unknown and
             ' this cast throws.
-            Dim ptControl As Point = CType(Me.Mult(CDbl(MyAverageCount)).Plus(Other).Divide(CDbl(MyAverageCount + 1)), Point)
+            Dim ptAverage As Point = CType(Me.Mult(CDbl(MyAverageCount)).Plus(Other).Divide(CDbl(MyAverageCount + 1)), Point)
             ' The count is raised only after the mean has used the old n.
             MyAverageCount += 1
-            X = ptControl.X
-            Y = ptControl.Y
-            Z = ptControl.Z
+            X = ptAverage.X
+            Y = ptAverage.Y
+            Z = ptAverage.Z
         End If
     End Sub
 
@@ -669,9 +669,9 @@ Public Class Point
         ' Point + Vector is handled here, so it is not routed through Base3D's equal-unit rule.
         ' The Vector's unit is not checked.
         If TypeOf Other Is Vector Then
-            Dim tveccontrol As Vector = CType(Other, Vector)
+            Dim tvec As Vector = CType(Other, Vector)
             ' The result is always a new Length point.
-            Return New Point(X + tveccontrol.X, Y + tveccontrol.Y, Z + tveccontrol.Z)
+            Return New Point(X + tvec.X, Y + tvec.Y, Z + tvec.Z)
         End If
         Return MyBase.Plus(Other)
     End Function
