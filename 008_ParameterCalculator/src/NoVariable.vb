@@ -30,7 +30,7 @@ Friend Class NotFoundVariable
   ''' </summary>
   Public Sub New(ByVal Label As String, ByVal xe As XElement)
     If Label.StartsWith("<?: ") Then MyLabel = Label Else MyLabel = "<?: " & Label & ">"
-    If Label.Contains("<ENTER NAME>") Then MyLabel = ""
+    If Label.Contains(Globals.DefaultVariableName) Then MyLabel = ""
     MyXE = xe
   End Sub
   Dim MyXE As XElement

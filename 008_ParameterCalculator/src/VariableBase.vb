@@ -22,7 +22,7 @@ Friend MustInherit Class VariableBase
   End Function
 
   Public Sub New()
-    MyBase.New("<ENTER NAME>")
+    MyBase.New(Globals.DefaultVariableName)
   End Sub
   Public Sub New(ByRef source As VariableBase)
     MyBase.New(source.MyLabel)
