@@ -61,7 +61,7 @@ Friend MustInherit Class VariableBase
     If ev.IsValid = False Then Return UnknownType.Unknown
     Dim dSample As Double = TimeToSampleSingle(ev.GetTime)
     Dim d As Double = Math.Round(dSample)
-    If dSample - d < 0.001 AndAlso dSample - d > -0.001 Then Return GetValue(CInt(d), allowCache)
+    If dSample - d < Globals.SampleErrorTolerance AndAlso dSample - d > -Globals.SampleErrorTolerance Then Return GetValue(CInt(d), allowCache)
     Dim samp1 As Integer = Math.Floor(dSample)
     Dim samp2 As Integer = Math.Ceiling(dSample)
     If samp2 = samp1 Then Return GetValue(samp1, allowCache)
@@ -98,7 +98,7 @@ Friend MustInherit Class VariableBase
   Public Function TimeToSample(ByVal time As Single, Optional ByVal bFloor As Boolean = False) As Integer
     Dim sampleEst As Double = TimeToSampleSingle(time)
     Dim isample As Double = Math.Round(sampleEst)
-    If sampleEst - isample < 0.001 AndAlso isample - sampleEst < 0.001 Then Return CInt(isample)
+    If sampleEst - isample < Globals.SampleErrorTolerance AndAlso isample - sampleEst < Globals.SampleErrorTolerance Then Return CInt(isample)
     If bFloor Then Return CInt(Math.Floor(sampleEst))
     Return CInt(Math.Ceiling(sampleEst))
   End Function
