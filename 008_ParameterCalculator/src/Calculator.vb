@@ -47,7 +47,7 @@ Public Class Calculator
         Functions.Initialize()
         EventClass.Initialize()
 
-        GlobalUtilities.Utils.SetRegistryKey("HKEY_CURRENT_USER\Software\dornevo\proCalc")
+        GlobalUtilities.Utils.SetRegistryKey(Globals.REG_KEY)
 
         ' LOAD Schemes. 
         Globals.InputSchemeList.LoadSchemes(New InputParamScheme(GlobalUtilities.Utils.DefaultName), True)
