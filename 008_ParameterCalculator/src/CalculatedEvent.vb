@@ -415,7 +415,7 @@ Friend Class CalculatedEvent
         With XERoot
             ' If Type is missing or not an EEventTypes name, Label is tried as one, then a fixed
             ' default.
-            Me.MyType = GetEnum(.@Type, GetType(EEventTypes), GetEnum(.@Label, GetType(EEventTypes), CType(8, EEventTypes)))
+            Me.MyType = GetEnum(.@Type, GetType(EEventTypes), GetEnum(.@Label, GetType(EEventTypes), EEventTypes.GeneralCustom))
         End With
         Me.MyXERoot = XERoot
     End Sub
