@@ -50,7 +50,7 @@ Friend MustInherit Class CombineParamsBaseClass
 			End If
 		Next
 		If count >= 1 Then
-			sum = sum.Divide(CDbl(count))
+			sum = sum.Divide(count)
 			Return sum
 		Else
 			Return UnknownType.Unknown
