@@ -660,10 +660,7 @@ Friend Class Calculated
     End Function
 
     Protected Overrides Function SaveXML() As System.Xml.Linq.XElement
-        Dim NewNode As XElement
-        NewNode = <Calculated Label=<%= MyLabel %> Function=<%= MyFunction.ToString() %> Negate=<%= MyNegateToken.ToString %> WriteToC3D=<%= MyWriteToC3D.ToString %>></>
-
-        Dim ret As XElement = New XElement(NewNode)
+        Dim ret As XElement = <Calculated Label=<%= MyLabel %> Function=<%= MyFunction.ToString() %> Negate=<%= MyNegateToken.ToString %> WriteToC3D=<%= MyWriteToC3D.ToString %>></>
 
         If Not String.IsNullOrEmpty(ParentVariable) OrElse AttachedMarkers.Length > 0 Then
             Dim sMarkers = String.Join(",", AttachedMarkers)

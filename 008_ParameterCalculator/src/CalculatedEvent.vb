@@ -404,8 +404,7 @@ Friend Class CalculatedEvent
                                      ConditionNumber=<%= Me.MyConditionNumber %>
                                      ConditionUnit=<%= Me.MyConditionUnit %>/>
 
-        ' This returns a copy of the element built above.
-        Return New XElement(XERoot)
+        Return XERoot
 
 
     End Function

@@ -252,7 +252,7 @@ Class CalculatedParam
                                 ValueEnum=<%= MyValueEnum %>
                                 ExportXMP=<%= MyXMPExport %>
                                 ExportExcel=<%= MyExcelExport %>/>
-        Return New XElement(e)
+        Return e
     End Function
 
     Public Overrides Sub ReadXML(ByRef XERoot As System.Xml.Linq.XElement)

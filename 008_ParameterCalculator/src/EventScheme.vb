@@ -58,7 +58,7 @@ Friend Class EventScheme
     Protected Overrides Function CreateXMLRoot() As XElement
         Dim xe As New XElement("EventScheme")
         xe.Add("")
-        Return New XElement(xe)
+        Return xe
     End Function
 
     Protected Overrides Sub SaveXMLFile()

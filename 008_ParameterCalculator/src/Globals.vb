@@ -325,7 +325,7 @@ Public Module Globals
             Log.Add(logError & "Variable """ & Label & """ not found.", ELogLevel.ERROR_VariableNotFound, False, True)
          End If
 
-         Return New NotFoundVariable(Label, New XElement(New XElement(XName.Get("Variable", ""))))
+         Return New NotFoundVariable(Label, New XElement("Variable"))
       Else
          Return New NoVariable()
       End If

@@ -77,9 +77,9 @@ Class InputParamScheme
 
     Protected Overrides Function CreateXMLRoot() As XElement
         Dim newRoot As XElement
-        newRoot = New XElement(XName.Get("InputScheme", ""))
+        newRoot = New XElement("InputScheme")
         newRoot.Add("")
-        Return New XElement(newRoot)
+        Return newRoot
     End Function
 
     Protected Overrides Sub SaveXMLFile()

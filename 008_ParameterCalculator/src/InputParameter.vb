@@ -142,8 +142,7 @@ Friend Class InputParameter
   Protected Overrides Function SaveXML() As XElement
     ' Type is written as the enum name with no BaseType attribute, so reading it back takes the
     ' GetEnum branch.
-    Dim xInputParam As XElement = <InputParameter Label=<%= MyLabel %> Type=<%= MyParamType.ToString %> Value=<%= MyData.GetValueString(True) %> Unit=<%= MyOutputUnit %>></InputParameter>
-    Return New XElement(xInputParam)
+    Return <InputParameter Label=<%= MyLabel %> Type=<%= MyParamType.ToString %> Value=<%= MyData.GetValueString(True) %> Unit=<%= MyOutputUnit %>></InputParameter>
   End Function
 End Class
 ''' <summary>
@@ -243,8 +242,7 @@ Friend Class XMPParameter
     MyData.ExtractValueFromString(GetString(XERoot.@Value, ""))
   End Sub
   Protected Overrides Function SaveXML() As XElement
-    Dim xInputParam As XElement = <XMPParameter Label=<%= MyLabel %> Type=<%= TypeString %> Value=<%= MyData.GetValueString(True) %>></XMPParameter>
-    Return New XElement(xInputParam)
+    Return <XMPParameter Label=<%= MyLabel %> Type=<%= TypeString %> Value=<%= MyData.GetValueString(True) %>></XMPParameter>
   End Function
 
 

@@ -155,7 +155,7 @@ Friend Class ParamScheme
 	Protected Overrides Function CreateXMLRoot() As XElement
 		Dim x As New XElement("ParamScheme")
 		x.Add("")
-		Return New XElement(x)
+		Return x
 	End Function
 
 	Protected Overrides Sub SaveXMLFile()

@@ -197,8 +197,7 @@ Friend Class Trial
     Public Sub SaveXMP()
         Try
             ' Create empty XMP document, we will append the parameters later
-            Dim doc As XElement = <XMPParameters></XMPParameters>
-            Dim XMPParams As New XElement(doc)
+            Dim XMPParams As XElement = <XMPParameters></XMPParameters>
 
             ' Look for XMP params in Globals.CurrentVariablesList (including unused, NeedsCalc=false)
             For Each param As BaseClassAllVariables In Globals.CurrentVariablesList

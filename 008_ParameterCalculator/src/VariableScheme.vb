@@ -60,7 +60,7 @@ Friend Class VariableScheme
     Protected Overrides Function CreateXMLRoot() As XElement
         Dim xe As XElement = New XElement("VariableScheme")
         xe.Add("")
-        Return New XElement(xe)
+        Return xe
     End Function
 
     Protected Overrides Sub SaveXMLFile()
