@@ -498,11 +498,7 @@ Module XMLDefs
 
         End With
 
-        ' New XElement(FunctionDefinitions) makes a deep copy, so the field gets its own tree,
-        ' separate from the local one built above. Anything added to the local tree after this
-        ' line would not appear in FunctionDefinitionXML. The other five tables are published the
-        ' same way.
-        FunctionDefinitionXML = New XElement(FunctionDefinitions)
+        FunctionDefinitionXML = FunctionDefinitions
 
         ' General parameter functions 
         Dim ParamFunctionDefinitions As New XElement("ParamFunctionDefinitions",
@@ -739,7 +735,7 @@ Module XMLDefs
                 )
             )
         End With
-        ParamFunctionDefinitionXML = New XElement(ParamFunctionDefinitions)
+        ParamFunctionDefinitionXML = ParamFunctionDefinitions
 
         ' ================================================================================
         '' Units
@@ -837,7 +833,7 @@ Module XMLDefs
                     )
             )
         End With
-        UnitXML = New XElement(Units)
+        UnitXML = Units
 
         ' ================================================================================
         '' Input Param Types
@@ -861,7 +857,7 @@ Module XMLDefs
                     "Calculated Parameter")
             )
         End With
-        InputParamTypeXML = New XElement(InputParamTypes)
+        InputParamTypeXML = InputParamTypes
 
         ' ================================================================================
         '' Enumration Definitions
@@ -888,7 +884,7 @@ Module XMLDefs
                     "% trial min")
             )
         End With
-        EnumStringsXML = New XElement(EnumStrings)
+        EnumStringsXML = EnumStrings
 
         ' ================================================================================
         '' Dialog Definitions
@@ -998,8 +994,6 @@ Module XMLDefs
         End With
         Dialog.Add(VariableDialog)
 
-        ' Dialog must already hold all four dialogs when this copy is taken. A dialog added after
-        ' this line would not appear in ConfigDialogDefinitionXML.
-        ConfigDialogDefinitionXML = New XElement(Dialog)
+        ConfigDialogDefinitionXML = Dialog
     End Sub
 End Module
