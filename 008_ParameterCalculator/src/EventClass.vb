@@ -149,7 +149,7 @@ Friend Class UnknownEvent
 
     Sub New()
         MyBase.New(EEventTypes.Unknown)
-        MyLabel = ("?")
+        MyLabel = UnknownLabel
     End Sub
 End Class
 
