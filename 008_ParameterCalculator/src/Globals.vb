@@ -334,7 +334,7 @@ Public Module Globals
    Friend Sub ResolveCurrentVariableList()
       ' Duplicates are collected first and removed after the loop, because removing inside For
       ' Each over the same list would throw.
-      Dim ListOfParamsThatCanBeResolved As New List(Of BaseClassAllVariables)
+      Dim DuplicatesToRemove As New List(Of BaseClassAllVariables)
       For Each var As BaseClassAllVariables In CurrentVariablesList
 
          'If we have the same name twice, we delete the one that was replaced by a Calculated 
@@ -348,15 +348,15 @@ Public Module Globals
                   ' Calculated ones and every non-Calculated one are marked for removal.
                   If TypeOf elem Is Calculated Then
                      If calcFound Then
-                        If Not ListOfParamsThatCanBeResolved.Contains(elem) Then
-                           ListOfParamsThatCanBeResolved.Add(elem)
+                        If Not DuplicatesToRemove.Contains(elem) Then
+                           DuplicatesToRemove.Add(elem)
                         End If
                      Else
                         calcFound = True
                      End If
                   Else
-                     If Not ListOfParamsThatCanBeResolved.Contains(elem) Then
-                        ListOfParamsThatCanBeResolved.Add(elem)
+                     If Not DuplicatesToRemove.Contains(elem) Then
+                        DuplicatesToRemove.Add(elem)
                      End If
                   End If
                End If
@@ -365,7 +365,7 @@ Public Module Globals
          End If
       Next
 
-      For Each bav As BaseClassAllVariables In ListOfParamsThatCanBeResolved
+      For Each bav As BaseClassAllVariables In DuplicatesToRemove
          CurrentVariablesList.Remove(bav)
       Next
 
