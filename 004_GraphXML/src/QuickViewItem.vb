@@ -112,6 +112,6 @@ Public Class QuickViewItem
                                  LineThickness=<%= LineThickness.ToString(Globalization.NumberFormatInfo.InvariantInfo) %>
                                  Colour=<%= Colour.R.ToString & " " & Colour.G.ToString & " " & Colour.B.ToString %>/>
         ' Each call returns a new element with no parent, ready to add to a page.
-        Return New XElement(xe)
+        Return xe
     End Function
 End Class

@@ -297,7 +297,7 @@ Public Class DialogBaseClass
 
         ' The "Empty" half records the item that was selected before the add. Undoing the add
         ' removes the new item and reselects that one.
-        Me.MyUndoList.Add(New XElement(New XElement("Empty", New XAttribute("ID", If(obj Is Nothing, 0, obj.ID)))))
+        Me.MyUndoList.Add(New XElement("Empty", New XAttribute("ID", If(obj Is Nothing, 0, obj.ID))))
         Me.MyUndoList.Add(newObj.SaveXML(True, True))
         Me.MyRedoList.Clear()
         UndoBtn.Enabled = True
@@ -342,7 +342,7 @@ Public Class DialogBaseClass
             Me.MyUndoList.Add(obj.SaveXML(True, True))
             ' This "Empty" has no ID, so redoing a removal leaves nothing selected. Undoing it
             ' recreates the item from the snapshot above.
-            Me.MyUndoList.Add(New XElement(New XElement("Empty")))
+            Me.MyUndoList.Add(New XElement("Empty"))
             Me.MyRedoList.Clear()
             UndoBtn.Enabled = True
             RedoBtn.Enabled = False
