@@ -1,6 +1,5 @@
 using System.Windows.Media.Media3D;
 using Primitive3DSurfaces;
-using Primitive3DSurfaceExtensions;
 
 namespace Workspace
 {

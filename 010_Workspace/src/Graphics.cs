@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Media.Media3D;
-using Utils;
 using DataProviderLib;
 using Primitive3DSurfaces;
 using VSKLibrary;

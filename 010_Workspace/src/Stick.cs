@@ -1,5 +1,4 @@
 using System.Windows.Media.Media3D;
-using Utils;
 using DataProviderLib;
 using Primitive3DSurfaces;
 using VSKLibrary;

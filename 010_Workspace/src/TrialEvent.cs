@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Windows.Media.Media3D;
-using Utils;
 using DataProviderLib;
 using Primitive3DSurfaces;
 using VSKLibrary;

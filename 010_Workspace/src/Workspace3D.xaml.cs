@@ -16,7 +16,6 @@ using System.Security;
 using VSKLibrary;
 using System.Windows.Resources;
 using DataProviderLib;
-using VCustControls;
 using GraphPage;
 
 namespace Workspace
