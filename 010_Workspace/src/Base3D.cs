@@ -27,7 +27,7 @@ namespace Workspace
 
         public virtual void UpdateVisual(XElement xe) { }
 
-        protected static double DP(string s)
+        protected static double ParseDouble(string s)
         {
             // The invariant culture makes XML numbers always use '.' as the decimal separator,
             // whatever the machine locale.
@@ -54,7 +54,7 @@ namespace Workspace
             {
                 // Sets a static degree value on the disc type before constructing the angle
                 // visual, so it affects discs built after this call.
-                Primitive3DSurfaces.FlatDisc3D.s_Degrees = DP(xe.Attribute("Value").Value);
+                Primitive3DSurfaces.FlatDisc3D.s_Degrees = ParseDouble(xe.Attribute("Value").Value);
                 return new AngleAroundAxis(name, ref v3d);
             }
             else if (xe.Name.LocalName == "EulerAngle")
@@ -93,18 +93,18 @@ namespace Workspace
         protected Vector3D GetVectorFromXML(XElement xe)
         {
             Vector3D v = new Vector3D();
-            v.X = DP(xe.Attribute("X").Value);
-            v.Y = DP(xe.Attribute("Y").Value);
-            v.Z = DP(xe.Attribute("Z").Value);
+            v.X = ParseDouble(xe.Attribute("X").Value);
+            v.Y = ParseDouble(xe.Attribute("Y").Value);
+            v.Z = ParseDouble(xe.Attribute("Z").Value);
             return v;
         }
 
         protected Point3D GetPointFromXML(XElement xe)
         {
             Point3D p = new Point3D();
-            p.X = DP(xe.Attribute("X").Value);
-            p.Y = DP(xe.Attribute("Y").Value);
-            p.Z = DP(xe.Attribute("Z").Value);
+            p.X = ParseDouble(xe.Attribute("X").Value);
+            p.Y = ParseDouble(xe.Attribute("Y").Value);
+            p.Z = ParseDouble(xe.Attribute("Z").Value);
             return p;
         }
     }

@@ -20,7 +20,7 @@ namespace Workspace
         // <EulerAngle X Y Z Order>: X, Y and Z are the first, second and third angle in degrees.
         public EulerAngle(string name, ref ModelVisual3D v3d, XElement xe) : base(ref v3d, name)
         {
-            m_Angles = new[] { DP(xe.Attribute("X").Value), DP(xe.Attribute("Y").Value), DP(xe.Attribute("Z").Value) };
+            m_Angles = new[] { ParseDouble(xe.Attribute("X").Value), ParseDouble(xe.Attribute("Y").Value), ParseDouble(xe.Attribute("Z").Value) };
             m_Order = xe.Attribute("Order") != null ? xe.Attribute("Order").Value : "XYZ";
             for (int i = 0; i < 3; i++)
             {
@@ -45,9 +45,9 @@ namespace Workspace
                 if (seg.Length == 2)
                 {
                     string[] m = seg[0].Element("Rotation").Attribute("Value").Value.Split(' ');
-                    for (int j = 0; j < 3; j++) f[j] = new Vector3D(DP(m[3 * j]), DP(m[3 * j + 1]), DP(m[3 * j + 2]));
+                    for (int j = 0; j < 3; j++) f[j] = new Vector3D(ParseDouble(m[3 * j]), ParseDouble(m[3 * j + 1]), ParseDouble(m[3 * j + 2]));
                     c = GetPointFromXML(seg[1].Element("Point"));
-                    size = DP(seg[0].Element("Number").Attribute("Value").Value);
+                    size = ParseDouble(seg[0].Element("Number").Attribute("Value").Value);
                 }
                 for (int i = 0; i < 3; i++)
                 {

@@ -89,9 +89,9 @@ namespace Workspace
             if (xe.Attribute("X") != null && xe.Attribute("Y") != null && xe.Attribute("Z") != null)
             {
                 SetPosition(
-                    DP(xe.Attribute("X").Value),
-                    DP(xe.Attribute("Y").Value),
-                    DP(xe.Attribute("Z").Value),
+                    ParseDouble(xe.Attribute("X").Value),
+                    ParseDouble(xe.Attribute("Y").Value),
+                    ParseDouble(xe.Attribute("Z").Value),
                     false);
             }
             else

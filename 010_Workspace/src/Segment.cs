@@ -83,11 +83,11 @@ namespace Workspace
 
                 if (xrot != null && xpoint != null && xlength != null)
                 {
-                    double length = DP(xlength.Attribute("Value").Value);
+                    double length = ParseDouble(xlength.Attribute("Value").Value);
                     Point3D pos = new Point3D();
-                    pos.X = DP(xpoint.Attribute("X").Value);
-                    pos.Y = DP(xpoint.Attribute("Y").Value);
-                    pos.Z = DP(xpoint.Attribute("Z").Value);
+                    pos.X = ParseDouble(xpoint.Attribute("X").Value);
+                    pos.Y = ParseDouble(xpoint.Attribute("Y").Value);
+                    pos.Z = ParseDouble(xpoint.Attribute("Z").Value);
 
                     string[] m_str = xrot.Attribute("Value").Value.Split(' ');
 
@@ -97,9 +97,9 @@ namespace Workspace
                     if (m_str.Length == 9)
                     {
                         Matrix3D m = new Matrix3D(
-                            DP(m_str[0]), DP(m_str[1]), DP(m_str[2]), 0.0,
-                            DP(m_str[3]), DP(m_str[4]), DP(m_str[5]), 0.0,
-                            DP(m_str[6]), DP(m_str[7]), DP(m_str[8]), 0.0,
+                            ParseDouble(m_str[0]), ParseDouble(m_str[1]), ParseDouble(m_str[2]), 0.0,
+                            ParseDouble(m_str[3]), ParseDouble(m_str[4]), ParseDouble(m_str[5]), 0.0,
+                            ParseDouble(m_str[6]), ParseDouble(m_str[7]), ParseDouble(m_str[8]), 0.0,
                             0.0, 0.0, 0.0, 1.0);
 
                         Vector3D x = new Vector3D(length, 0.0, 0.0);

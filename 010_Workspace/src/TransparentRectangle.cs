@@ -25,14 +25,14 @@ namespace Workspace
             if (point != null && normal != null)
             {
                 Vector3D n = new Vector3D(
-                    DP(normal.Attribute(XName.Get("X")).Value),
-                    DP(normal.Attribute(XName.Get("Y")).Value),
-                    DP(normal.Attribute(XName.Get("Z")).Value));
+                    ParseDouble(normal.Attribute(XName.Get("X")).Value),
+                    ParseDouble(normal.Attribute(XName.Get("Y")).Value),
+                    ParseDouble(normal.Attribute(XName.Get("Z")).Value));
 
                 Point3D p = new Point3D(
-                    DP(point.Attribute( XName.Get("X")).Value),
-                    DP(point.Attribute( XName.Get("Y")).Value),
-                    DP(point.Attribute( XName.Get("Z")).Value));
+                    ParseDouble(point.Attribute( XName.Get("X")).Value),
+                    ParseDouble(point.Attribute( XName.Get("Y")).Value),
+                    ParseDouble(point.Attribute( XName.Get("Z")).Value));
 
                 // Always a 2000 by 2000 square centred on the point, facing along the normal.
                 SetPosition(2000, 2000, p, n);

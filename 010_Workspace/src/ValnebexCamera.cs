@@ -39,7 +39,7 @@ namespace Workspace
                 XElement k = c.Descendants("KeyFrame").FirstOrDefault();
                 if (k == null || k.Attribute("POSITION") == null) continue;
                 string[] s = k.Attribute("POSITION").Value.Split(new[] { ' ' }, System.StringSplitOptions.RemoveEmptyEntries);
-                cameras.Add(new ValnebexCamera("Camera " + (cameras.Count + 1), new Point3D(DP(s[0]), DP(s[1]), DP(s[2])), ref v3d));
+                cameras.Add(new ValnebexCamera("Camera " + (cameras.Count + 1), new Point3D(ParseDouble(s[0]), ParseDouble(s[1]), ParseDouble(s[2])), ref v3d));
             }
             return cameras.ToArray();
         }
