@@ -34,24 +34,24 @@ namespace Workspace
             Vector3D Center = (p1 + p2 + p3 + p4) / 4.0;
             // Half-edge vectors are taken from the centre to the midpoints of the p4-p1 and p1-p2
             // edges. Doubling them gives the plate width and length.
-            Vector3D m_Vector1 = ((p4 + p1) / 2.0) - Center;
-            Vector3D m_Vector2 = ((p1 + p2) / 2.0) - Center;
-            double width = m_Vector1.Length * 2.0;
-            double length = m_Vector2.Length * 2.0;
-            Vector3D m_Up = Vector3D.CrossProduct(m_Vector1, m_Vector2);
+            Vector3D vector1 = ((p4 + p1) / 2.0) - Center;
+            Vector3D vector2 = ((p1 + p2) / 2.0) - Center;
+            double width = vector1.Length * 2.0;
+            double length = vector2.Length * 2.0;
+            Vector3D up = Vector3D.CrossProduct(vector1, vector2);
             // Vector1 is recomputed from Vector2 and Up so the three axes are mutually
             // perpendicular even if the corners are not a perfect rectangle.
-            m_Vector1 = Vector3D.CrossProduct(m_Vector2, m_Up);
-            m_Vector1.Normalize();
-            m_Vector2.Normalize();
-            m_Up.Normalize();
+            vector1 = Vector3D.CrossProduct(vector2, up);
+            vector1.Normalize();
+            vector2.Normalize();
+            up.Normalize();
 
             // The columns are the plate axes, so Transform maps plate-local vectors into scene
             // coordinates.
             m_PlateRotation = new MatrixTransform3D(new Matrix3D(
-                m_Vector1.X, m_Vector2.X, m_Up.X, 0.0,
-                m_Vector1.Y, m_Vector2.Y, m_Up.Y, 0.0,
-                m_Vector1.Z, m_Vector2.Z, m_Up.Z, 0.0,
+                vector1.X, vector2.X, up.X, 0.0,
+                vector1.Y, vector2.Y, up.Y, 0.0,
+                vector1.Z, vector2.Z, up.Z, 0.0,
                 0.0, 0.0, 0.0, 1.0));
 
             Vector3D temp = new Vector3D(0.0, 0.0, 1.0);

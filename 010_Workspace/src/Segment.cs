@@ -89,17 +89,17 @@ namespace Workspace
                     pos.Y = ParseDouble(xpoint.Attribute("Y").Value);
                     pos.Z = ParseDouble(xpoint.Attribute("Z").Value);
 
-                    string[] m_str = xrot.Attribute("Value").Value.Split(' ');
+                    string[] rotationValues = xrot.Attribute("Value").Value.Split(' ');
 
                     // A rotation string without exactly nine space-separated values is ignored,
                     // and the previous pose stays on screen, because this path does not hide the
                     // segment.
-                    if (m_str.Length == 9)
+                    if (rotationValues.Length == 9)
                     {
                         Matrix3D m = new Matrix3D(
-                            ParseDouble(m_str[0]), ParseDouble(m_str[1]), ParseDouble(m_str[2]), 0.0,
-                            ParseDouble(m_str[3]), ParseDouble(m_str[4]), ParseDouble(m_str[5]), 0.0,
-                            ParseDouble(m_str[6]), ParseDouble(m_str[7]), ParseDouble(m_str[8]), 0.0,
+                            ParseDouble(rotationValues[0]), ParseDouble(rotationValues[1]), ParseDouble(rotationValues[2]), 0.0,
+                            ParseDouble(rotationValues[3]), ParseDouble(rotationValues[4]), ParseDouble(rotationValues[5]), 0.0,
+                            ParseDouble(rotationValues[6]), ParseDouble(rotationValues[7]), ParseDouble(rotationValues[8]), 0.0,
                             0.0, 0.0, 0.0, 1.0);
 
                         Vector3D x = new Vector3D(length, 0.0, 0.0);

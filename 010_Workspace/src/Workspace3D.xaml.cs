@@ -866,10 +866,10 @@ namespace Workspace
                     {
                         // A drag across the full width turns the view 2π. A drag down the full
                         // height tilts it by π.
-                        double dim_X = (double)MyViewport.GetValue(FrameworkElement.ActualHeightProperty);
-                        double dim_Y = (double)MyViewport.GetValue(FrameworkElement.ActualWidthProperty);
-                        Longitude += (2.0 * Math.PI) * (pos.X - ButtonDownPos.X) / dim_Y;
-                        Latitude -= Math.PI * (ButtonDownPos.Y - pos.Y) / dim_X;
+                        double viewportHeight = (double)MyViewport.GetValue(FrameworkElement.ActualHeightProperty);
+                        double viewportWidth = (double)MyViewport.GetValue(FrameworkElement.ActualWidthProperty);
+                        Longitude += (2.0 * Math.PI) * (pos.X - ButtonDownPos.X) / viewportWidth;
+                        Latitude -= Math.PI * (ButtonDownPos.Y - pos.Y) / viewportHeight;
                         while (Longitude > 2.0 * Math.PI) Longitude -= 2.0 * Math.PI;
                         while (Longitude < 0.0) Longitude += 2.0 * Math.PI;
                         // Latitude stays just short of ±π/2, so the look direction never becomes
