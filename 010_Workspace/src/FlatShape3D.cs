@@ -40,12 +40,12 @@ namespace Workspace
             {}
             else
             {
-                double a5 = Vector3D.AngleBetween(new Vector3D(0.0, 1.0, 0.0), new Vector3D(normal.X, normal.Y, 0.0));
+                double turn = Vector3D.AngleBetween(new Vector3D(0.0, 1.0, 0.0), new Vector3D(normal.X, normal.Y, 0.0));
                 if (normal.X > 0.0)
-                    a5 = -a5;
+                    turn = -turn;
                 Vector3D v = new Vector3D(0.0, 0.0, 1.0);
                 m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AxisProperty, v);
-                m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AngleProperty, a5);
+                m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AngleProperty, turn);
             }
             
             m_Scale.ScaleX = width;
@@ -56,13 +56,13 @@ namespace Workspace
             m_Trans.OffsetZ = center.Z;
             // If the normal is parallel to Z, the cross product is zero and the tilt angle is 0 or
             // 180.
-            Vector3D a = Vector3D.CrossProduct(new Vector3D(0.0,0.0,1.0), normal);
+            Vector3D tiltAxis = Vector3D.CrossProduct(new Vector3D(0.0,0.0,1.0), normal);
             m_Rot.CenterX = center.X;
             m_Rot.CenterY = center.Y;
             m_Rot.CenterZ = center.Z;
-            double a6 = Vector3D.AngleBetween(new Vector3D(0.0, 0.0, 1.0), normal);
-            m_Rot.Rotation.SetValue(AxisAngleRotation3D.AxisProperty, a);
-            m_Rot.Rotation.SetValue(AxisAngleRotation3D.AngleProperty, a6);
+            double tilt = Vector3D.AngleBetween(new Vector3D(0.0, 0.0, 1.0), normal);
+            m_Rot.Rotation.SetValue(AxisAngleRotation3D.AxisProperty, tiltAxis);
+            m_Rot.Rotation.SetValue(AxisAngleRotation3D.AngleProperty, tilt);
         }
     }
 }

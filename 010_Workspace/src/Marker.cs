@@ -98,9 +98,9 @@ namespace Workspace
                 this.Hide();
         }
 
-        public void NewFrameAvailable(double x, double y, double z, bool o)
+        public void NewFrameAvailable(double x, double y, double z, bool occluded)
         {
-            SetPosition(x, y, z, o);
+            SetPosition(x, y, z, occluded);
         }
     }
 }

@@ -51,10 +51,10 @@ namespace Workspace
         /// </summary>
         public void SetMatrix(Matrix3D m)
         {
-            const double fig = 200.0;
-            Vector3D x = new Vector3D(fig, 0.0, 0.0);
-            Vector3D y = new Vector3D(0.0, fig, 0.0);
-            Vector3D z = new Vector3D(0.0, 0.0, fig);
+            const double axisLength = 200.0;
+            Vector3D x = new Vector3D(axisLength, 0.0, 0.0);
+            Vector3D y = new Vector3D(0.0, axisLength, 0.0);
+            Vector3D z = new Vector3D(0.0, 0.0, axisLength);
 
             x *= m;
             y *= m;

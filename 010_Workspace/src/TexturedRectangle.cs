@@ -14,10 +14,10 @@ namespace Workspace
         {
             // The image loads from an absolute path or URI; a relative path makes the Uri
             // constructor throw.
-            BitmapImage image3 = new BitmapImage(new Uri(textureImagePath, UriKind.Absolute));
+            BitmapImage image = new BitmapImage(new Uri(textureImagePath, UriKind.Absolute));
             // Height over width, so a 640 by 480 image gives 0.75.
-            m_AspectRatio = image3.Height / image3.Width;
-            m_Rect.Material = new DiffuseMaterial(new ImageBrush(image3));
+            m_AspectRatio = image.Height / image.Width;
+            m_Rect.Material = new DiffuseMaterial(new ImageBrush(image));
             Show();
         }
 

@@ -169,11 +169,11 @@ namespace Workspace
             m_Walls[1].SetPosition(m_DefaultFloorSize, 0.0, new Point3D(0.0, -5000.0, m_Walls[1].m_AspectRatio * 5000.0), new System.Windows.Media.Media3D.Vector3D(0.0, 1.0, 0.0));
             m_Walls[2].SetPosition(m_DefaultFloorSize, 0.0, new Point3D(5000.0, 0.0, m_Walls[2].m_AspectRatio * 5000.0), new System.Windows.Media.Media3D.Vector3D(-1.0, 0.0, 0.0));
             m_Walls[3].SetPosition(m_DefaultFloorSize, 0.0, new Point3D(-5000.0, 0.0, m_Walls[3].m_AspectRatio * 5000.0), new System.Windows.Media.Media3D.Vector3D(1.0, 0.0, 0.0));
-            BigBox _BigBox = new BigBox();
+            BigBox bigBox = new BigBox();
             // The box uses a fully transparent material, so it adds geometry to the scene without
             // being visible.
-            _BigBox.Material = new System.Windows.Media.Media3D.DiffuseMaterial(new SolidColorBrush(Color.FromArgb(0, 0, 0, 0)));
-            MyViewport.Children.Add(_BigBox);
+            bigBox.Material = new System.Windows.Media.Media3D.DiffuseMaterial(new SolidColorBrush(Color.FromArgb(0, 0, 0, 0)));
+            MyViewport.Children.Add(bigBox);
             m_GraphPage = new GraphPage2D();
             m_FullScreenGraphPage = new GraphPage2D();
             // Both graph pages share one handler, so the maximise button on either page toggles
@@ -772,12 +772,12 @@ namespace Workspace
                         {
                             // The first subject that owns the hit geometry and has a name supplies
                             // the hover text and the point to label.
-                            Base3D DL = this.m_Subjects[s].GetPrimitiveFromGeo(ref hitgeo);
-                            if (DL != null && !string.IsNullOrEmpty(DL.ToString()))
+                            Base3D hitItem = this.m_Subjects[s].GetPrimitiveFromGeo(ref hitgeo);
+                            if (hitItem != null && !string.IsNullOrEmpty(hitItem.ToString()))
                             {
-                                m_HitPoint = DL.GetPosition();
-                                m_HitText = DL.ToString();
-                                m_HitGeo = DL;
+                                m_HitPoint = hitItem.GetPosition();
+                                m_HitText = hitItem.ToString();
+                                m_HitGeo = hitItem;
 
                                 return HitTestResultBehavior.Stop;                                
                             } 
