@@ -42,15 +42,15 @@ namespace Workspace
         protected override void OnRender(System.Windows.Media.DrawingContext dc)
         {
             // The minimum and maximum labels are always drawn, centred on the two ends of the bar.
-            FormattedText f = new FormattedText(((int)this.Minimum).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), System.Convert.ToDouble(10), System.Windows.Media.Brushes.White);
+            FormattedText f = new FormattedText(((int)this.Minimum).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 10.0, System.Windows.Media.Brushes.White);
             dc.DrawText(f, new Point(-f.Width / 2, 0));
             double lastTextEnd = f.Width/2;
-            f = new FormattedText(((int)this.Maximum).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), System.Convert.ToDouble(10), System.Windows.Media.Brushes.White);
+            f = new FormattedText(((int)this.Maximum).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 10.0, System.Windows.Media.Brushes.White);
             dc.DrawText(f, new Point(this.ActualWidth - f.Width / 2, 0));
             double nextTextStart = (this.ActualWidth - f.Width / 2);
             foreach (double d in this.Ticks)
             {
-                f = new FormattedText(((int)d).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), System.Convert.ToDouble(10), System.Windows.Media.Brushes.White);
+                f = new FormattedText(((int)d).ToString(), CultureInfo.GetCultureInfo("en-us"), FlowDirection.LeftToRight, new Typeface("Verdana"), 10.0, System.Windows.Media.Brushes.White);
                 // The tick value is mapped linearly onto the width; the scale is undefined when
                 // Maximum equals Minimum.
                 double p = this.ActualWidth * (d - this.Minimum) / (this.Maximum - this.Minimum);

@@ -271,7 +271,7 @@ namespace Workspace
                 // Each plate contributes its four corners to FpBB.
                 for (int c = 0; c < 4; c++)
                 {
-                    FpBB.Expand((double)Corners[c, 0], (double)Corners[c, 1], (double)Corners[c, 2]);
+                    FpBB.Expand(Corners[c, 0], Corners[c, 1], Corners[c, 2]);
                 }
             }
             m_BB = new DataProviderLib.BoundingBox();
@@ -329,8 +329,8 @@ namespace Workspace
             m_Walls[2].SetPosition(m_CamBB[4] - m_CamBB[1], (m_CamBB[4] - m_CamBB[1]) * m_Walls[2].m_AspectRatio, new Point3D(m_CamBB[3], (m_CamBB[1] + m_CamBB[4]) / 2.0, (m_CamBB[4] - m_CamBB[1]) * m_Walls[2].m_AspectRatio / 2.0), new System.Windows.Media.Media3D.Vector3D(-1.0, 0.0, 0.0));
             m_Walls[3].SetPosition(m_CamBB[4] - m_CamBB[1], (m_CamBB[4] - m_CamBB[1]) * m_Walls[3].m_AspectRatio, new Point3D(m_CamBB[0], (m_CamBB[1] + m_CamBB[4]) / 2.0, (m_CamBB[4] - m_CamBB[1]) * m_Walls[3].m_AspectRatio / 2.0), new System.Windows.Media.Media3D.Vector3D(1.0, 0.0, 0.0));
             SetGraphPosition();
-            TBSlider.Minimum = (double)m_FirstFrame;
-            TBSlider.Maximum = (double)m_LastFrame;
+            TBSlider.Minimum = m_FirstFrame;
+            TBSlider.Maximum = m_LastFrame;
             int tick_unit = 1;
             int tick_mult = 5;
             // The tick spacing steps through 1, 5, 10, 50, 100, 500 and so on until there are at
@@ -355,11 +355,11 @@ namespace Workspace
             {
                 if (tick > m_FirstFrame)
                 {
-                    TBSlider.Ticks.Add((double)tick);
+                    TBSlider.Ticks.Add(tick);
                 }
             }
             MyTickBar.ClearEvents(true);
-            MyTickBar.s_VideoFrameRate = (double)m_DP.VideoRate;
+            MyTickBar.s_VideoFrameRate = m_DP.VideoRate;
             // The frame period in 100 ns ticks. For example, a 100 Hz video rate gives 1e7 / 100 =
             // 100000 ticks, which is 10 ms per frame.
             m_Timer.Interval = new TimeSpan((long)(1e7 / MyTickBar.s_VideoFrameRate));
@@ -931,8 +931,8 @@ namespace Workspace
                 this.m_Subjects[s].NewFrameAvailable(m_DP, FrameNumber);
                 SetGraphPosition();
                 SetCameraPosition();
-                this.m_GraphPage.SetHorizontalCursorValue((double)FrameNumber);
-                this.m_FullScreenGraphPage.SetHorizontalCursorValue((double)FrameNumber);
+                this.m_GraphPage.SetHorizontalCursorValue(FrameNumber);
+                this.m_FullScreenGraphPage.SetHorizontalCursorValue(FrameNumber);
                 for (int i = 0; i < m_Forceplates.Length; i++)
                 {
                     double[] forceAndMoment = m_DP.GetForcesAndMoments(i, FrameNumber);
@@ -1030,7 +1030,7 @@ namespace Workspace
                     // Every visual built from this element carries the label text "Name: Value",
                     // or empty text when either attribute is missing. Values with empty text get
                     // no label.
-                    value = xe.Attribute("Name").Value.ToString() + ": " + xe.Attribute("Value").Value.ToString();
+                    value = xe.Attribute("Name").Value + ": " + xe.Attribute("Value").Value;
                 }
                 foreach (XElement v in xe.Elements())
                 {
