@@ -159,8 +159,7 @@ namespace Workspace
 
         public override Point3D GetPosition()
         {
-            Point3D p = new Point3D(m_Trans.OffsetX, m_Trans.OffsetY, m_Trans.OffsetZ);
-            return p;
+            return new Point3D(m_Trans.OffsetX, m_Trans.OffsetY, m_Trans.OffsetZ);
         }
 
         public bool HitTest(ref GeometryModel3D geo)

@@ -43,8 +43,7 @@ namespace Workspace
                 double turn = Vector3D.AngleBetween(new Vector3D(0.0, 1.0, 0.0), new Vector3D(normal.X, normal.Y, 0.0));
                 if (normal.X > 0.0)
                     turn = -turn;
-                Vector3D v = new Vector3D(0.0, 0.0, 1.0);
-                m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AxisProperty, v);
+                m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AxisProperty, new Vector3D(0.0, 0.0, 1.0));
                 m_PreRot.Rotation.SetValue(AxisAngleRotation3D.AngleProperty, turn);
             }
             

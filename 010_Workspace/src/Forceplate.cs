@@ -54,8 +54,6 @@ namespace Workspace
                 vector1.Z, vector2.Z, up.Z, 0.0,
                 0.0, 0.0, 0.0, 1.0));
 
-            Vector3D temp = new Vector3D(0.0, 0.0, 1.0);
-            temp = m_PlateRotation.Transform(temp);
             m_PlateOffset = Center;
             m_Plate.SetPosition(width, length,
                 new Point3D(0.0, 0.0, 0.0) + m_PlateOffset,
