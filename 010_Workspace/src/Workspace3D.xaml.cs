@@ -162,7 +162,7 @@ namespace Workspace
             // The floor sits 0.1 below the walkway at z = 0. Coplanar rectangles would fight for
             // depth, so this keeps the walkway drawn on top.
             m_Floor.SetPosition(m_DefaultFloorSize, m_DefaultFloorSize, new Point3D(0.0, 0.0, -0.1), new System.Windows.Media.Media3D.Vector3D(0.0, 0.0, 1.0));
-            m_Walkway.SetPosition(2000.0, 2000.0, new Point3D(0.0, 0.0, 0.0), new System.Windows.Media.Media3D.Vector3D(0.0, 0.0, 1.0));
+            m_Walkway.SetPosition(m_DefaultWalkwaySize, m_DefaultWalkwaySize, new Point3D(0.0, 0.0, 0.0), new System.Windows.Media.Media3D.Vector3D(0.0, 0.0, 1.0));
             // The walls stand at ±5000, half of the default floor size, so they enclose the
             // default floor. Each wall faces inwards along its normal.
             m_Walls[0].SetPosition(m_DefaultFloorSize, 0.0, new Point3D(0.0, 5000.0, m_Walls[0].m_AspectRatio * 5000.0), new System.Windows.Media.Media3D.Vector3D(0.0, -1.0, 0.0));
@@ -256,8 +256,8 @@ namespace Workspace
             //if the camera bounding box is invalid, then use the default instead
             if (m_CamBB[0] >= m_CamBB[3] || m_CamBB[1] >= m_CamBB[4] || m_CamBB[2] >= m_CamBB[5])
             {
-                m_CamBB[0] = -10000.0;
-                m_CamBB[1] = -10000.0;
+                m_CamBB[0] = -m_DefaultFloorSize;
+                m_CamBB[1] = -m_DefaultFloorSize;
                 m_CamBB[3] = m_DefaultFloorSize;
                 m_CamBB[4] = m_DefaultFloorSize;
             }
