@@ -1,7 +1,7 @@
 ''' <summary>
 ''' A value of a parameter with an optional time span given by start and end events.
 ''' </summary>
-<System.Diagnostics.DebuggerDisplay("Value = {MyValue.GetValueAsString()} Start={MyStart.GetTime()} End={MyEnd.GetTime()} Ref={MyParameter.MyLabel}")> _
+<System.Diagnostics.DebuggerDisplay("Value = {MyValue.GetValueString()} Start={MyStart.GetTime()} End={MyEnd.GetTime()} Ref={MyParameter.MyLabel}")> _
 Class ValueWithTime
     Implements IComparable
 
