@@ -205,8 +205,7 @@ Friend Class GroupParameterDefiner
 
         For i = 0 To VariableListBox.Items.Count - 1
             cVar = CType(VariableListBox.Items(i), VariableBase)
-            ' Found by local name, since a label such as "Lab Origin" is no XML name and cannot be asked for.
-            xRoot = MyXML.Elements().FirstOrDefault(Function(x) x.Name.LocalName = cVar.Label)
+            xRoot = GetVariableXE(cVar)
             VariableListBox.SetItemChecked(i, If(xRoot Is Nothing, False, GetBoolean(xRoot.@Selected, True)))
             If xRoot IsNot Nothing Then
                 For Each x As XElement In xRoot.Elements("Functions").Elements()
@@ -342,20 +341,15 @@ Friend Class GroupParameterDefiner
         End If
     End Sub
 
-    Private Function GetSelectedVariableXE() As XElement
-        If VariableListBox.SelectedItem Is Nothing Then
-            Return Nothing
-        Else
-            With CType(Me.VariableListBox.SelectedItem, VariableBase)
-                ' Returns Nothing when the variable has no entry in the scheme yet.
-                Return MyXML.Element(.Label)
-            End With
-        End If
+    Private Function GetVariableXE(ByVal var As VariableBase) As XElement
+        ' Returns Nothing when the variable has no entry in the scheme yet. Found by local name,
+        ' since a label such as "Lab Origin" is no XML name and cannot be asked for.
+        Return MyXML.Elements().FirstOrDefault(Function(x) x.Name.LocalName = var.Label)
     End Function
 
     Private Sub VariableListBox_ItemCheck(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles VariableListBox.ItemCheck
         ' The row being checked, which need not be the selected one: UpdateSelectedVariables sets every row.
-        Dim xCur As XElement = MyXML.Elements().FirstOrDefault(Function(x) x.Name.LocalName = CType(VariableListBox.Items(e.Index), VariableBase).Label)
+        Dim xCur As XElement = GetVariableXE(CType(VariableListBox.Items(e.Index), VariableBase))
         If xCur IsNot Nothing Then
             ' ItemCheck fires before the check state changes, so the new state comes from
             ' e.NewValue. CStr gives "True" or "False".
