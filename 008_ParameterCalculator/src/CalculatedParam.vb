@@ -16,6 +16,16 @@ Class CalculatedParam
     Public MyXMPExport As Boolean = False
     Public MyExcelExport As Boolean = True
 
+    Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' A copy of Other, made through the XML it saves, so it shares none of Other's arrays.
+    ''' </summary>
+    Sub New(ByRef Other As CalculatedParam)
+        ReadXML(Other.SaveXML(False, True))
+    End Sub
+
     Public Overrides ReadOnly Property VariableType() As VariableType
         Get
             Return VariableType.CalculatedParameter

@@ -6,9 +6,7 @@ Public Class ParameterDialog
         If bCopy Then
             ' A copy is built from the selection, which must be a CalculatedParam.
             Dim obj As CalculatedParam = CType(GetSelectedObject(), CalculatedParam)
-            Dim copy As New CalculatedParam
-            copy.ReadXML(obj.SaveXML(False, True))
-            Return copy
+            Return New CalculatedParam(obj)
         End If
 
         Return New CalculatedParam
