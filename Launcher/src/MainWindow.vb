@@ -119,13 +119,7 @@ Public Class MainWindow
 
     Private Sub ChooseExportFile(ByVal type As Calculator.EExportType, ByVal filter As String)
         Using dlg As New SaveFileDialog With {.Filter = filter, .OverwritePrompt = False}
-            If dlg.ShowDialog(Me) <> DialogResult.OK Then Return
-            Calculator.ExportType = type
-            Select Case type
-                Case Calculator.EExportType.Excel : Calculator.ExportFilenameExcel = dlg.FileName
-                Case Calculator.EExportType.CSV : Calculator.ExportFilenameCSV = dlg.FileName
-                Case Else : Calculator.ExportFilenameTAB = dlg.FileName
-            End Select
+            If dlg.ShowDialog(Me) = DialogResult.OK Then SetExportFile(type, dlg.FileName)
         End Using
     End Sub
 

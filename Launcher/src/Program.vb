@@ -42,19 +42,9 @@ Public Module Program
         Try
             While a < args.Length
                 Select Case args(a).ToLowerInvariant()
-                    Case "--csv"
-                        Calculator.ExportType = Calculator.EExportType.CSV
-                        Calculator.ExportFilenameCSV = args(a + 1)
-                        Calculator.DoExportParameters = True
-                        a += 1
-                    Case "--tab"
-                        Calculator.ExportType = Calculator.EExportType.TAB
-                        Calculator.ExportFilenameTAB = args(a + 1)
-                        Calculator.DoExportParameters = True
-                        a += 1
-                    Case "--excel"
-                        Calculator.ExportType = Calculator.EExportType.Excel
-                        Calculator.ExportFilenameExcel = args(a + 1)
+                    Case "--csv", "--tab", "--excel"
+                        ' The option names the export type: "--csv" is EExportType.CSV.
+                        SetExportFile([Enum].Parse(GetType(Calculator.EExportType), args(a).Substring(2), True), args(a + 1))
                         Calculator.DoExportParameters = True
                         a += 1
                     Case "--cycles"
@@ -89,5 +79,15 @@ Public Module Program
         dp.Quit()
         Return If(anyErrors, 1, 0)
     End Function
+
+    ''' <summary>Exports the parameters as type, to file; each type keeps its own file.</summary>
+    Public Sub SetExportFile(ByVal type As Calculator.EExportType, ByVal file As String)
+        Calculator.ExportType = type
+        Select Case type
+            Case Calculator.EExportType.Excel : Calculator.ExportFilenameExcel = file
+            Case Calculator.EExportType.CSV : Calculator.ExportFilenameCSV = file
+            Case Else : Calculator.ExportFilenameTAB = file
+        End Select
+    End Sub
 
 End Module
